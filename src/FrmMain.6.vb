@@ -1,0 +1,322 @@
+Imports System.Data.OleDb
+Imports System.Threading
+
+Partial Public Class FrmMain
+    Inherits System.Windows.Forms.Form
+
+#Region "TextBoxen"
+    Private Delegate Sub setLabelTxtInvoker(ByVal text As String, ByVal lbl As Label)
+
+
+    Private Sub TextBox3_KeyDown(sender As Object, e As KeyEventArgs) Handles TextBox3.KeyDown
+        If e.KeyCode = Keys.Enter Then
+            ' Suppressing the key stops the Enter key from reaching the text box. Up and Down only
+            ' move focus.
+            e.SuppressKeyPress = True
+            TextBox6.Focus()
+        ElseIf e.KeyCode = Keys.Down Then
+            TextBox6.Focus()
+        ElseIf e.KeyCode = Keys.Up Then
+            TextBox4.Focus()
+        End If
+    End Sub
+
+    Private Sub TextBox4_KeyDown(sender As Object, e As KeyEventArgs) Handles TextBox4.KeyDown
+        If e.KeyCode = Keys.Enter Then
+            e.SuppressKeyPress = True
+            TextBox3.Focus()
+        ElseIf e.KeyCode = Keys.Down Then
+            TextBox3.Focus()
+        ElseIf e.KeyCode = Keys.Up Then
+            TextBox5.Focus()
+        End If
+    End Sub
+
+    Private Sub TextBox5_KeyDown(sender As Object, e As KeyEventArgs) Handles TextBox5.KeyDown
+        If e.KeyCode = Keys.Enter Then
+            e.SuppressKeyPress = True
+            TextBox4.Focus()
+        ElseIf e.KeyCode = Keys.Down Then
+            TextBox4.Focus()
+        ElseIf e.KeyCode = Keys.Up Then
+            TextBox2.Focus()
+        End If
+    End Sub
+
+    Private Sub TextBox5_LostFocus(sender As Object, e As EventArgs) Handles TextBox5.LostFocus
+        ' TextBox6 is filled only while it is empty, so a value typed by the user is kept. For
+        ' example, "A" and "B" give "A-B".
+        If TextBox6.Text = "" Then
+            If TextBox5.Text <> "" Then
+                TextBox6.Text = TextBox1.Text & "-" & TextBox5.Text
+            Else
+                TextBox6.Text = TextBox1.Text
+            End If
+        End If
+
+    End Sub
+    Private Sub TextBox6_KeyDown(sender As Object, e As KeyEventArgs) Handles TextBox6.KeyDown
+        If e.KeyCode = Keys.Enter Then
+            e.SuppressKeyPress = True
+            TextBox1.Focus()
+        ElseIf e.KeyCode = Keys.Down Then
+            TextBox1.Focus()
+        ElseIf e.KeyCode = Keys.Up Then
+            TextBox3.Focus()
+        End If
+    End Sub
+#End Region 'TextBoxen
+
+    Private Sub ToolStripStatusLabel5_Click(sender As Object, e As EventArgs) Handles ToolStripStatusLabel5.Click
+    End Sub
+
+    Private Sub UpdateDataBase()
+        Dim i As Integer = 1
+        Dim sqlStmt As String = ""
+        Dim sqlStmt2 As String = ""
+        Dim cmd As New OleDbCommand
+        Dim sZielDB As String = CreateSyncConnectionStrg()
+
+        If TestConnection(sZielDB) Then
+            Dim tmpConna As New OleDbConnection(sZielDB)
+            tmpConna.Open()
+
+            ' The loop stops at the first DatabaseN section without a Titel. Sections must
+            ' therefore be numbered without gaps, starting at 1.
+            While Get_InI("Database" & i, "Titel", "") <> ""            'solange es eine weitere Datenbank gibt
+                Dim DBtyp As Integer = Val(Get_InI("Settings", "Typ", "0"))
+                Dim TabName As String = Get_InI("Database" & i, "ZielTabelle", "")
+                If TabName <> "" Then
+                    If Not DbTableExists(TabName, sZielDB) Then
+                        CreateNewDalmetroDataTable(TabName, sZielDB)
+                    End If
+
+                    ' Extra1 serves as the marker for both columns. When it is missing, Extra1 and
+                    ' Extra2 are added together.
+                    If Not DbFieldExists("Extra1", TabName, sZielDB) Then       'Wenn eine Spalte nicht existiert dann prüfen ob alle Spalten vorhanden sind.
+
+                        Select Case DBtyp
+                            Case 0
+                                ' Doubling "]" keeps a bracket in the table name from closing the
+                                ' bracketed identifier early.
+                                sqlStmt = "ALTER TABLE [" & TabName.Replace("]", "]]") & "] ADD [Extra1] CHAR(50) NULL;"
+                                sqlStmt2 = "ALTER TABLE [" & TabName.Replace("]", "]]") & "] ADD [Extra2] CHAR(50) NULL;"
+                            Case 1
+                                sqlStmt = "ALTER TABLE [" & TabName.Replace("]", "]]") & "] ADD [Extra1] [varchar] (50) NULL;"
+                                sqlStmt2 = "ALTER TABLE [" & TabName.Replace("]", "]]") & "] ADD [Extra2] [varchar] (50) NULL;"
+                        End Select
+                        cmd.Connection = tmpConna
+                        ExeCuteQuery(sqlStmt, cmd)
+                        ExeCuteQuery(sqlStmt2, cmd)
+
+                    End If
+                End If
+                i += 1      'setzt den zähler hoch.
+            End While
+            tmpConna.Close()
+        End If
+    End Sub
+
+#Region "Notify Icon"
+    Private Sub NeuToolStripMenuItem1_Click(sender As Object, e As EventArgs) Handles NeuToolStripMenuItem1.Click
+        NewItem()
+    End Sub
+
+    Private Sub NotifyIcon2_MouseDoubleClick(sender As Object, e As MouseEventArgs) Handles NotifyIcon1.MouseDoubleClick
+        Try
+            Me.Visible = True
+            Me.WindowState = FormWindowState.Normal
+            NotifyIcon1.Visible = False
+            Me.ShowInTaskbar = True
+            Me.Show()
+        Catch ex As Exception
+            ' The last frame of the exception trace is this handler's own method. File name and
+            ' line are only available when debug symbols are present; otherwise the line is 0.
+            Dim oStackTrace As StackTrace = New StackTrace(ex, True)
+
+            'hole die aktuelle Methode, Zeile und Programmdateinamen
+            Dim aktuelleMethode = oStackTrace.GetFrame(oStackTrace.FrameCount - 1)
+            Dim iZeilennummer As Integer = aktuelleMethode.GetFileLineNumber
+            Dim sMethode As String = aktuelleMethode.GetMethod().Name
+            Dim sProgrammName As String = aktuelleMethode.GetFileName
+
+            ' Inside the IDE the error is shown in a message box; in normal use it is written only
+            ' to the log file.
+            If IsExecutedInIDE() Then
+                MessageBox.Show("Fehler in " & ExtractFileName(sProgrammName) & vbNewLine & "Methode: " & sMethode & vbNewLine & "Zeile " & iZeilennummer & vbNewLine & "Meldung:" & ex.Message, PKtName, MessageBoxButtons.OK)
+            Else
+                WriteErrorLogFile(sMethode, ExtractFileName(sProgrammName), iZeilennummer, ex.Message)
+            End If
+        End Try
+    End Sub
+
+    Private Sub ToolStripMenuItem5_Click(sender As Object, e As EventArgs) Handles ToolStripMenuItem5.Click
+        CloseMyApplication()
+    End Sub
+
+    Private Sub ToolStripMenuItem3_Click(sender As Object, e As EventArgs) Handles ToolStripMenuItem3.Click
+        ' The restore runs only when the form is not already in the Normal state.
+        If Me.WindowState <> FormWindowState.Normal Then
+            Me.WindowState = FormWindowState.Normal
+            Me.ShowInTaskbar = True
+        End If
+    End Sub
+
+    Private Sub DatenbankEinstellungenToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles DatenbankEinstellungenToolStripMenuItem.Click
+        FrmDestinationDatabase.Show()
+    End Sub
+
+
+#End Region 'Notify Icon
+End Class
+
+#Region "Thread"
+Public Class MyTasks
+    Public Shared _thread As Thread
+    Public Shared _shutdownEvent As New ManualResetEvent(False)
+
+    ''' <summary>
+    ''' The interval is read once per Start, so a changed setting takes effect only after the thread
+    ''' is restarted. With an interval of 0 or less, the sync condition holds after every second.
+    ''' </summary>
+    Public Shared Sub DoWork()
+        Dim i As Integer = Val(Get_InI("Settings", "InterVal", "15")) 'Default 15 Minuten 
+        Dim Counter As Integer = 0                                    'Sekunden Zähler 
+        Dim minute As Integer = 0
+
+        Do
+            ' set the Boolean flag to True that you can show in your Form, that this thread is active.
+            ThreadIsRunning = True
+
+            ' Sleep for one second.
+            System.Threading.Thread.Sleep(TimeSpan.FromSeconds(1.0))
+            Try
+                Counter += 1
+                ' Counter holds seconds and minute holds whole minutes since the last sync. For
+                ' example, with i = 15, minute = 0 and Counter = 1, the display shows "14 min 59
+                ' sek".
+                If Counter >= 60 Then
+                    minute += 1
+                    Counter = 0
+                End If
+                ' Counter is 0 only right after a minute rollover, so the full remaining minutes
+                ' are shown without seconds.
+                If Counter = 0 Then
+                    If i - minute <= 0 Then
+                        ThreadOutput = 60 - Counter & " sek"
+                    Else
+                        ThreadOutput = i - minute & " min"
+                    End If
+                Else
+                    If i - minute - 1 <= 0 Then
+                        ThreadOutput = 60 - Counter & " sek"
+                    Else
+                        ThreadOutput = i - minute - 1 & " min" & " " & 60 - Counter & " sek"
+                    End If
+                End If
+                If minute >= i Then
+                    ' The sync runs on this worker thread, and the countdown pauses until it
+                    ' returns. Both counters are reset afterwards, so the next interval starts
+                    ' after the sync ends.
+                    FrmMain.SyncMyDataBases(False)
+                    Counter = 0
+                    minute = 0
+                End If
+                ' Check if you get a shutdown event. But check only if the event is not recognized (!stop),
+                ' else your loop will run until the end of the time (sure, when try for over an hour, it may be an idea to wait one second).
+                If _shutdownEvent.WaitOne(0) Then
+                    Exit Do
+                End If
+            Catch ex As System.Threading.SynchronizationLockException
+            End Try
+            ' loop until you get the shutdown event.
+        Loop While Not _shutdownEvent.WaitOne(0)
+        ' set the Boolean flag to False that you can show in your Form, that this thread is dead.
+        ThreadOutput = i & " min"
+        ThreadIsRunning = False
+    End Sub
+
+    Public Shared Sub Start()
+        ' The event must be reset before the new thread starts. Otherwise a Set left over from a
+        ' previous Stop would end the new loop after its first second.
+        _shutdownEvent.Reset()                          'Setzt den ManualResetEvent zurück.
+        _thread = New Thread(AddressOf DoWork)          'Erstellt ein neuer Thread.
+        _thread.Start()
+    End Sub
+
+    Public Shared Sub [Stop]()
+        _shutdownEvent.Set()                           'Setzt den ManualResetEvent.
+        ' Join blocks the caller until DoWork leaves its loop. That can take up to a second, plus
+        ' any sync that is already running.
+        _thread.Join()
+        ThreadIsRunning = False
+    End Sub
+End Class
+#End Region 'Thread
+
+#Region "Hourglass-Cursor erstellen"
+
+Public Class Cls_Hourglass
+    Implements IDisposable
+
+    Private ReadOnly _formInstance As Form
+    Private Shared _instanceCounter As Integer
+
+    Public Sub New(ByVal pFormInstance As Form)
+        _formInstance = pFormInstance
+        _instanceCounter += 1
+        Enabled = True
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        ' The counter is decremented before Enabled is cleared, so the "_instanceCounter <= 0"
+        ' test passes only for the last open instance. Nested hourglasses therefore keep the wait
+        ' cursor until the outermost one is disposed.
+        _instanceCounter -= 1
+        Enabled = False
+    End Sub
+
+    <System.Runtime.InteropServices.DllImport("user32.dll", EntryPoint:="SendMessage")>
+    Private Shared Function SendMessage(ByVal hWnd As IntPtr, ByVal msg As Integer,
+                                             ByVal wp As IntPtr, ByVal lp As IntPtr) As IntPtr
+
+    End Function
+
+    Public Property Enabled As Boolean
+        Get
+            Return _formInstance.UseWaitCursor
+        End Get
+        Set(value As Boolean)
+
+            If _formInstance IsNot Nothing AndAlso Enabled <> value Then
+                ' While the application-wide wait cursor is on, this form's cursor is only ever
+                ' switched on, never off.
+                If Not Application.UseWaitCursor OrElse value Then
+                    If value OrElse _instanceCounter <= 0 Then
+                        _formInstance.UseWaitCursor = value
+                        ' The cursor refresh runs on the form's UI thread. When called from
+                        ' another thread, it is queued with BeginInvoke.
+                        If _formInstance.InvokeRequired Then
+                            _formInstance.BeginInvoke(New Action(
+                                Sub()
+                                    If _formInstance.Handle <> IntPtr.Zero Then
+                                        ' Forces a mouse move and the new cursor shape will appear immediatly
+                                        SendMessage(_formInstance.Handle, 32, _formInstance.Handle, New IntPtr(1))
+                                    End If
+                                End Sub))
+                        Else
+                            If _formInstance.Handle <> IntPtr.Zero Then
+                                ' Forces a mouse move and the new cursor shape will appear immediatly
+                                SendMessage(_formInstance.Handle, 32, _formInstance.Handle, New IntPtr(1))
+                            End If
+                        End If
+                    End If
+                End If
+            End If
+        End Set
+    End Property
+
+
+End Class
+
+#End Region
