@@ -304,7 +304,7 @@ Partial Public Class FrmMain
                 End If
         End Select
 
-        Dim mySyncDB As String = mdlMain.CreateSyncConnectionStrg
+        Dim mySyncDB As String = CreateSyncConnectionStrg()
 
         'Zieltabelle
         Dim DataTabel As String

@@ -8,14 +8,6 @@ Imports System.Runtime.InteropServices
 Partial Public Class FrmMain
     Inherits System.Windows.Forms.Form
 
-    <DllImport("user32.dll", EntryPoint:="ReleaseCapture")>
-    Private Shared Sub ReleaseCapture()
-    End Sub
-
-    <DllImport("user32.dll", EntryPoint:="SendMessage")>
-    Public Shared Sub SendMessage(ByVal hWnd As IntPtr, ByVal wMsg As Integer, ByVal wParam As Integer, ByVal iParam As Integer)
-    End Sub
-
     Private Sub ConnectNewDataBase()
         Dim MyConnection As String
         Dim Bresult As Boolean
@@ -172,6 +164,10 @@ Partial Public Class FrmMain
         LogFileName = AddBackslash(StartPath, "\") & "error.txt"
         SystemLogFileName = AddBackslash(StartPath, "\") & "logging.txt"
 
+        ' pelsarix.mdb is searched in the program folder, Documents\PelsaRix and
+        ' CommonProgramFiles\PelsaRix; the first one found is the default sync database.
+        DatabaseName = Search_Internal_AccessDB()
+
         ConnectionStrg = Get_InI(PKtName, "Seriennummer", "")
 
         Dim validate As New SKGL.Validate With {
@@ -194,6 +190,15 @@ Partial Public Class FrmMain
         End If
 
         ToolStripProgressBar1.Value = ToolStripProgressBar1.Minimum
+
+        ' On the first run the sync database found above and the target type Access (Typ 0) are
+        ' written, so that CreateSyncConnectionStrg finds them.
+        If Get_InI("Settings", "Datenbank", "") = "" Then
+            Write_INI("Settings", "Datenbank", DatabaseName)
+        End If
+        If Get_InI("Settings", "Typ", "") = "" Then
+            Write_INI("Settings", "Typ", "0")
+        End If
 
         LblDataBaseNumer.Text = ""
         Label20.Visible = False
@@ -258,6 +263,11 @@ Partial Public Class FrmMain
         End If
 
         CmbConnection.SelectedIndex = 0
+
+        'Zieltabellen einlesen
+        If SyncerConnectionStrg <> "" Then
+            List_DalmetroTables(ComboZielTables, SyncerConnectionStrg)
+        End If
 
         ' Anything other than "1" is treated as off, and the normalized "0" or "1" is written
         ' back, so the key always exists afterwards.

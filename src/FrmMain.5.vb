@@ -82,13 +82,13 @@ Partial Public Class FrmMain
         Dim TableOwner As String
         TableOwner = Get_InI("Database" & CStr(DataBaseNumber), "TabellenUsername", "")
 
-        ' In this method ClearTable only sends every row down the insert branch; nothing here
-        ' empties the table first.
+        ' ClearTable removes this database's target rows before the read, so every row goes down
+        ' the insert branch.
         If Get_InI("Database" & CStr(DataBaseNumber), "DeleteBevor", "0") = "1" Then
             ClearTable = True
         End If
-        ' Without an ID column, rows cannot be matched to existing ones. Every row is inserted and
-        ' the delete pass below is skipped.
+        ' Without an ID column, rows cannot be matched to existing ones. This database's rows are
+        ' removed, every row is inserted again and the delete pass below is skipped.
         If Val(Get_InI("Database" & CStr(DataBaseNumber), "IDFeld", "0")) <= 0 Then 'keine ID Map ist vorhanden 
             ClearTable = True
             VIDNumber = -1
@@ -183,6 +183,12 @@ Partial Public Class FrmMain
                     ' bound.
                     Dim totalrows As Integer = Convert.ToInt32(command.ExecuteScalar())
                     WriteLogFile("Datensätze gefunden: " & CStr(totalrows))
+
+                    If ClearTable Then ' Alle Einträge die aus dieser Datenbank stammen löschen
+                        Dim CmdDelete As New OleDbCommand("", SyncConnection)
+                        CmdDelete.Parameters.AddWithValue("?", DataBaseNumber)
+                        ExeCuteQuery("Delete From [" & KontaktName & "] where ([FromDatabase] IN (?));", CmdDelete)
+                    End If
 
                     odbcDR = cmd.ExecuteReader()
 

@@ -13,7 +13,7 @@ Imports Microsoft.Win32
 Partial Public Class frmMain
     Inherits System.Windows.Forms.Form
 
-    Private Sub Form1_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub Form1_Load_1(ByVal sender As System.Object, ByVal e As System.EventArgs)
 
         Dim MyErg As String
         Dim MyBoolean As Boolean
@@ -296,7 +296,7 @@ Partial Public Class frmMain
     ''' Tests the source connection chosen in the form and fills ComboTabelle with its tables, views
     ''' or schemas.
     ''' </summary>
-    Private Sub ConnectNewDataBase()
+    Private Sub ConnectNewDataBase_1()
 
         Dim MyConnection As String
         Dim MyErg As Boolean
@@ -423,13 +423,13 @@ Partial Public Class frmMain
     ''' wählen" placeholder. The function returns False on any error, leaving only the placeholder
     ''' in each list.
     ''' </summary>
-    Private Function List_Felder(ByVal ConnectionStrg As String, ByVal Tabelle As String) As Boolean
+    Private Function List_Felder_1(ByVal ConnectionStrg As String, ByVal Tabelle As String) As Boolean
 
         Dim myOleDbConnection As New OleDbConnection
         Dim myOleDbCommand As New OleDbCommand
 
         Dim sRet As String
-        List_Felder = False
+        List_Felder_1 = False
 
         ComboBox1.Items.Clear()
         ComboBox2.Items.Clear()
@@ -511,7 +511,7 @@ Partial Public Class frmMain
                 Me.ComboBox12.SelectedIndex = 0
                 Me.ComboBox13.SelectedIndex = 0
 
-                List_Felder = True
+                List_Felder_1 = True
             Catch ex As Exception
                 Dim myErr As StackTrace = New StackTrace(ex, True)
                 ' The last frame of the exception's trace belongs to this method, so the logged
@@ -676,7 +676,7 @@ Partial Public Class frmMain
     ''' Returns True when none of ComboBox1 to ComboBox13 has a column selected, since index 0 is
     ''' the placeholder. ComboIDField and ComboSortField are not checked.
     ''' </summary>
-    Private Function KeinVerknüpfung() As Boolean
+    Private Function KeinVerknüpfung_1() As Boolean
 
         Dim Leer As Boolean = True
         If ComboBox1.SelectedIndex > 0 Then Leer = False
@@ -693,7 +693,7 @@ Partial Public Class frmMain
         If ComboBox12.SelectedIndex > 0 Then Leer = False
         If ComboBox13.SelectedIndex > 0 Then Leer = False
 
-        KeinVerknüpfung = Leer
+        KeinVerknüpfung_1 = Leer
 
     End Function
 

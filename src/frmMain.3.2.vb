@@ -8,7 +8,7 @@ Partial Public Class frmMain
     ''' Nothing happens unless Button1 is disabled, and the save goes ahead only when a table is
     ''' chosen and KeinVerknüpfung() returns False.
     ''' </summary>
-    Private Sub Button2_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button2.Click
+    Private Sub Button2_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Dim Database_Number As Integer
         Dim NewDatabase As Boolean
         Dim Titel As String
@@ -212,7 +212,7 @@ Partial Public Class frmMain
     ''' Adds Extra1 and Extra2 to every saved target table that does not yet have Extra1. Both
     ''' columns are added together, so a table is skipped as soon as Extra1 exists.
     ''' </summary>
-    Private Sub UpdateDataBase()
+    Private Sub UpdateDataBase_1()
         'This sub Updates all Connections
         Dim Database_Number As Integer = 1
         Dim Sql As String = ""
@@ -275,7 +275,7 @@ Partial Public Class frmMain
         End While
     End Function
 
-    Private Sub DatabasesToolStripMenuItem_DropDownItemClicked(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs) Handles DatabasesToolStripMenuItem.DropDownItemClicked
+    Private Sub DatabasesToolStripMenuItem_DropDownItemClicked_1(ByVal sender As Object, ByVal e As System.Windows.Forms.ToolStripItemClickedEventArgs)
         Dim Database_Number As Integer
         ' The drop-down is closed and the form repainted before the settings are loaded, so the
         ' menu does not stay drawn over the form while loading runs.

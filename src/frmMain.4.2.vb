@@ -226,12 +226,11 @@ Partial Public Class frmMain
                                             ByVal e As System.EventArgs) _
                                             Handles SettingsToolStripMenuItem.Click
 
-        FrmDatabase.Show()
+        FrmDestinationDatabase.Show()
     End Sub
 
-    Private Sub Button3_Click(ByVal sender As System.Object, _
-                               ByVal e As System.EventArgs) _
-                               Handles Button3.Click
+    Private Sub Button3_Click_1(ByVal sender As System.Object, _
+                               ByVal e As System.EventArgs)
 
         If Val(LblDataBaseNumer.Text) > 0 Then
             Dim MyDatenbankNumber As Integer = CInt(Val(LblDataBaseNumer.Text))
@@ -249,9 +248,9 @@ Partial Public Class frmMain
                 ' an unsaved change in the combo does not change which sync routine runs.
                 Dim MyServerType As Integer = CInt(Val(Get_InI("Database" & MyDatenbankNumber, "ServerType", ""))) '" 0 = MS; 1 = ODBC; 2 = Access"
                 If MyServerType = 1 Then
-                    SyncronisiereDataBaseODBC(MyDatenbankNumber)
+                    SyncronisiereDataBaseODBC(MyDatenbankNumber, True)
                 Else
-                    SyncronisiereDataBase(MyDatenbankNumber)
+                    SyncronisiereDataBase(MyDatenbankNumber, True)
                 End If
 
 
@@ -269,7 +268,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub ControlValue(ByVal MyOn As Boolean)
+    Private Sub ControlValue_1(ByVal MyOn As Boolean)
         ComboBox1.Enabled = MyOn
         ComboBox2.Enabled = MyOn
         ComboBox3.Enabled = MyOn
@@ -325,23 +324,23 @@ Partial Public Class frmMain
     ''' numbering hides every later database. The caller must set ThreadIsRunning to True first, or
     ''' the loop stops after Database1.
     ''' </summary>
-    Public Sub SyncMyDataBases()
+    Public Sub SyncMyDataBases(ByVal Display As Boolean)
         Dim MyI As Integer = 1
         While Get_InI("Database" & MyI, "ServerType", "") <> ""
-            Application.DoEvents()
-            Application.DoEvents()
+            If Display Then Application.DoEvents()
+            If Display Then Application.DoEvents()
             Dim MyServerType As Integer = CInt(Val(Get_InI("Database" & MyI, "ServerType", ""))) '" 0 = MS; 1 = ODBC; 2 = Access"
 
             If MyServerType = 1 Then
-                SyncronisiereDataBaseODBC(MyI)
+                SyncronisiereDataBaseODBC(MyI, Display)
             Else
-                SyncronisiereDataBase(MyI)
+                SyncronisiereDataBase(MyI, Display)
             End If
 
 
             MyI += 1
-            Application.DoEvents()
-            Application.DoEvents()
+            If Display Then Application.DoEvents()
+            If Display Then Application.DoEvents()
             ' Cancelling is checked only after a database has finished syncing, and it reads
             ' ThreadIsRunning, not CancelRunning. The Stop branch of Button3 clears
             ' ThreadIsRunning, which ends this loop.

@@ -107,8 +107,8 @@ Partial Public Class FrmMain
             Deleted = True
         End If
         ' Without an ID column there is no way to find an existing target row, so Deleted is
-        ' forced on and every source row is inserted. IDFeldNumber -1 keeps the ID block in the
-        ' row loop from running.
+        ' forced on: this database's target rows are removed and every source row is inserted
+        ' again. IDFeldNumber -1 keeps the ID block in the row loop from running.
         If Val(Get_InI("Database" & DataBaseNumber, "IDFeld", "0")) <= 0 Then
             Deleted = True ' Immer löschen wenn kein IDFeld ausgewählt wurde.
             IDFeldNumber = -1
@@ -192,6 +192,12 @@ Partial Public Class FrmMain
 
                     WriteLogFile(Connectionstring)
                     WriteLogFile(Connectionstrdest)
+
+                    If Deleted Then ' Alle Einträge die aus dieser Datenbank stammen löschen
+                        Dim CmdDelete As New OleDbCommand("", connection2)
+                        CmdDelete.Parameters.AddWithValue("?", DataBaseNumber)
+                        ExeCuteQuery("Delete From [" & Tabellenname & "] where ([FromDatabase] IN (?));", CmdDelete)
+                    End If
 
                     'Daten per Reader um gesamte Tabelle auslesen
                     ReaderQuery = CmdQuery.ExecuteReader

@@ -376,7 +376,7 @@ Partial Public Class frmMain
 
         Return SyncSuccessful
     End Function
-    Private Sub GetExtension(ByVal DataBaseNumber As Integer)
+    Private Sub GetExtension_1(ByVal DataBaseNumber As Integer)
 
         Ext1 = Get_InI("Database" & CStr(DataBaseNumber), "Firma", "")
         If Ext1 <> "" Then

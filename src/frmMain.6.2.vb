@@ -12,7 +12,7 @@ Partial Public Class frmMain
     ''' Example: TextBox1 "Main" and TextBox5 "2" give "Main-2"; with TextBox5 empty the result is
     ''' "Main".
     ''' </summary>
-    Private Sub TextBox5_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBox5.LostFocus
+    Private Sub TextBox5_LostFocus_1(ByVal sender As Object, ByVal e As System.EventArgs)
         If TextBox6.Text = "" Then
             If TextBox5.Text <> "" Then
                 TextBox6.Text = (TextBox1.Text & "-") + TextBox5.Text
@@ -23,14 +23,14 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub TextBox2_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBox2.GotFocus
+    Private Sub TextBox2_GotFocus_1(ByVal sender As Object, ByVal e As System.EventArgs)
     End Sub
 
     ''' <summary>
     ''' Enter and Down move to the next field and Up to the previous one. SuppressKeyPress stops the
     ''' Enter keystroke from being processed by the text box itself.
     ''' </summary>
-    Private Sub TextBox2_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles TextBox2.KeyDown
+    Private Sub TextBox2_KeyDown_1(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
         If e.KeyCode = Keys.Enter Then
             e.SuppressKeyPress = True
             TextBox5.Focus()
@@ -41,7 +41,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub TextBox4_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles TextBox4.KeyDown
+    Private Sub TextBox4_KeyDown_1(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
         If e.KeyCode = Keys.Enter Then
             e.SuppressKeyPress = True
             TextBox3.Focus()
@@ -53,7 +53,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub TextBox3_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles TextBox3.KeyDown
+    Private Sub TextBox3_KeyDown_1(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
         If e.KeyCode = Keys.Enter Then
             e.SuppressKeyPress = True
             TextBox6.Focus()
@@ -64,7 +64,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub TextBox6_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles TextBox6.KeyDown
+    Private Sub TextBox6_KeyDown_1(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
         If e.KeyCode = Keys.Enter Then
             e.SuppressKeyPress = True
             TextBox1.Focus()
@@ -79,7 +79,7 @@ Partial Public Class frmMain
     ''' TextBox15 to TextBox18 form a closed ring: Enter or Down goes 15, 16, 17, 18, then back to
     ''' 15, and Up goes the reverse way.
     ''' </summary>
-    Private Sub TextBox15_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles TextBox15.KeyDown
+    Private Sub TextBox15_KeyDown_1(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
         If e.KeyCode = Keys.Enter Then
             e.SuppressKeyPress = True
             TextBox16.Focus()
@@ -90,7 +90,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub TextBox16_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles TextBox16.KeyDown
+    Private Sub TextBox16_KeyDown_1(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
         If e.KeyCode = Keys.Enter Then
             e.SuppressKeyPress = True
             TextBox17.Focus()
@@ -101,7 +101,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub TextBox17_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles TextBox17.KeyDown
+    Private Sub TextBox17_KeyDown_1(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
         If e.KeyCode = Keys.Enter Then
             e.SuppressKeyPress = True
             TextBox18.Focus()
@@ -112,7 +112,7 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub TextBox18_KeyDown(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs) Handles TextBox18.KeyDown
+    Private Sub TextBox18_KeyDown_1(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyEventArgs)
         If e.KeyCode = Keys.Enter Then
             e.SuppressKeyPress = True
             TextBox15.Focus()
@@ -127,7 +127,7 @@ Partial Public Class frmMain
     ''' TextBox15 is copied into TextBox18 only if TextBox18 is empty, which keeps a value entered
     ''' by hand.
     ''' </summary>
-    Private Sub TextBox15_LostFocus(ByVal sender As Object, ByVal e As System.EventArgs) Handles TextBox15.LostFocus
+    Private Sub TextBox15_LostFocus_1(ByVal sender As Object, ByVal e As System.EventArgs)
         If TextBox18.Text = "" Then
             TextBox18.Text = TextBox15.Text
         End If
@@ -163,11 +163,11 @@ Partial Public Class frmMain
     End Sub
 
 
-    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
+    Private Sub Button1_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs)
         ConnectNewDataBase()
     End Sub
 
-    Private Sub ComboTabelle_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles ComboTabelle.SelectedIndexChanged
+    Private Sub ComboTabelle_SelectedIndexChanged_1(ByVal sender As System.Object, ByVal e As System.EventArgs)
         ' An empty selection and the "Bitte wählen" entry are skipped, so no connection is
         ' attempted for them.
         If ComboTabelle.Text = "" Or ComboTabelle.Text = "Bitte wählen" Then
@@ -200,7 +200,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub CmbConnection_SelectedIndexChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmbConnection.SelectedIndexChanged
+    Private Sub CmbConnection_SelectedIndexChanged_1(ByVal sender As System.Object, ByVal e As System.EventArgs)
 
         ' Each connection type has its own group box, and the chosen one is brought to the front.
         ' An index of -1 (nothing selected) leaves the boxes as they are.
@@ -227,7 +227,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub GroupBox1_Enter(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles GroupBox1.Enter
+    Private Sub GroupBox1_Enter_1(ByVal sender As System.Object, ByVal e As System.EventArgs)
 
     End Sub
 
@@ -235,7 +235,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub BtnClose_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnClose.Click
+    Private Sub BtnClose_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs)
         ' Closing is refused while either the form's Running flag or ThreadIsRunning is set.
         If Running = True Or ThreadIsRunning = True Then
             MsgBox("Programm kann nicht beeendet werden, da ein Task läuft")
@@ -247,7 +247,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub BtnMinimized_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles BtnMinimized.Click
+    Private Sub BtnMinimized_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs)
         Me.WindowState = FormWindowState.Minimized
     End Sub
 
@@ -262,18 +262,18 @@ Partial Public Class frmMain
         SendMessage(Handle, &H112, &HF012, 0)
     End Sub
 
-    Private Sub Label36_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Label36.Click
+    Private Sub Label36_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs)
 
     End Sub
 
-    Private Sub Label36_MouseDown(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs) Handles Label36.MouseDown
+    Private Sub Label36_MouseDown_1(ByVal sender As Object, ByVal e As System.Windows.Forms.MouseEventArgs)
         ' Same handling as Panel1, so pressing the mouse on the title label acts like pressing it
         ' on the panel.
         ReleaseCapture()
         SendMessage(Handle, &H112, &HF012, 0)
     End Sub
 
-    Private Sub LblDataBaseNumer_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles LblDataBaseNumer.TextChanged
+    Private Sub LblDataBaseNumer_TextChanged_1(ByVal sender As System.Object, ByVal e As System.EventArgs)
         ' Val reads only the leading number and gives 0 for text that is not numeric, so Button3
         ' is enabled only for a value above zero.
         If Val(LblDataBaseNumer.Text) > 0 Then
@@ -283,11 +283,11 @@ Partial Public Class frmMain
         End If
     End Sub
 
-    Private Sub TextBox2_TextChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles TextBox2.TextChanged
+    Private Sub TextBox2_TextChanged_1(ByVal sender As System.Object, ByVal e As System.EventArgs)
 
     End Sub
 
-    Private Sub TextBox2_KeyPress(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs) Handles TextBox2.KeyPress
+    Private Sub TextBox2_KeyPress_1(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
         ' Only the characters 0 to 9 (codes 48 to 57) are accepted; every other character, control
         ' characters included, is discarded.
         If Asc(e.KeyChar) < 48 Or Asc(e.KeyChar) > 57 Then
@@ -299,7 +299,7 @@ Partial Public Class frmMain
 
     End Sub
 
-    Private Sub NeuToolStripMenuItem1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles NeuToolStripMenuItem1.Click
+    Private Sub NeuToolStripMenuItem1_Click_1(ByVal sender As System.Object, ByVal e As System.EventArgs)
         NewItem()
     End Sub
 

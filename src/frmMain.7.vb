@@ -4,30 +4,6 @@ Partial Public Class frmMain
     Friend WithEvents NotifyIcon2 As System.Windows.Forms.NotifyIcon
 
 
-    Public Sub New()
-        InitializeComponent()
-
-        ' Without a control box the title-bar buttons are gone; BtnMinimized and BtnClose are the
-        ' only on-form controls for this.
-        Me.ControlBox = False
-        Me.DoubleBuffered = True 'Double Buffering im Windows.Forms.Form nutzen (schneller!)
-        ' Maximizing fills only the primary screen's working area, as measured at construction, so
-        ' the taskbar stays visible.
-        Me.MaximizedBounds = Screen.PrimaryScreen.WorkingArea
-    End Sub
-
-    'Intercept Show window
-    Protected Overrides ReadOnly Property CreateParams() As CreateParams
-        Get
-            ' Class styles are read only when the window handle is created, so the shadow cannot
-            ' be toggled on an existing handle.
-            Dim cp As CreateParams = MyBase.CreateParams
-            cp.ClassStyle = cp.ClassStyle Or CS_DROPSHADOW 'Drop Shadow immer aktiviert
-            Return cp
-        End Get
-    End Property
-
-
     ''' <summary>
     ''' Existing menu items are not removed, so calling this again appends a second set of titles.
     ''' </summary>
@@ -44,7 +20,7 @@ Partial Public Class frmMain
         Loop
         If i > 1 Then ToolStripMenuItem1.Visible = True
     End Sub
-    Private Sub AddMenu(MyValue As String)
+    Private Sub AddMenu_1(MyValue As String)
         Dim mi As ToolStripMenuItem
         mi = New ToolStripMenuItem With {.Text = MyValue}
         DatabasesToolStripMenuItem.DropDownItems.Add(mi)
