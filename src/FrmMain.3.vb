@@ -334,8 +334,9 @@ Partial Public Class FrmMain
                 Me.Show()
             Else
                 NotifyIcon1.Visible = True
-                Me.WindowState = FormWindowState.Minimized
+                ' ShowInTaskbar re-creates the window, so it is set before the window is minimized.
                 ShowInTaskbar = False
+                Me.WindowState = FormWindowState.Minimized
                 Me.Hide()
             End If
         Else

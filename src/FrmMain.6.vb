@@ -155,10 +155,12 @@ Partial Public Class FrmMain
     End Sub
 
     Private Sub ToolStripMenuItem3_Click(sender As Object, e As EventArgs) Handles ToolStripMenuItem3.Click
-        ' The restore runs only when the form is not already in the Normal state.
+        ' The restore runs only when the form is not already in the Normal state. Minimizing hid
+        ' the form (Form1_Resize), so it is shown again, as the tray double-click does.
         If Me.WindowState <> FormWindowState.Normal Then
             Me.WindowState = FormWindowState.Normal
             Me.ShowInTaskbar = True
+            Me.Show()
         End If
     End Sub
 

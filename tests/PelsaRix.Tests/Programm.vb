@@ -7,8 +7,8 @@ Imports System.Threading
 
 ''' <summary>
 ''' Starts the program's main window as the program does, through the My.Forms default instance, on
-''' an STA thread of its own with a message loop; answers its message and input boxes and keeps
-''' what they said.
+''' one STA window thread with a message loop (one for all tests: Mono's WinForms keeps the first);
+''' answers the program's message and input boxes and keeps what they said.
 ''' </summary>
 Public NotInheritable Class Programm
     Implements IDisposable
@@ -19,9 +19,8 @@ Public NotInheritable Class Programm
     ''' <summary>DialogResult for the next message box, String for the next input box.</summary>
     Public ReadOnly Answers As New Queue(Of Object)
     Public Form As PelsaRix.FrmMain
-    Private ReadOnly UiThread As Thread
-    Private Marshal As Control
-    Private Stopping As Boolean
+    Private Shared ReadOnly Marshal As Control = StartUi()
+    Private Shared Current As Programm
 
     ''' <summary>Writes a fresh system.ini next to the exe and removes the logs.</summary>
     Public Shared Sub Ini(ParamArray lines() As String)
@@ -30,24 +29,31 @@ Public NotInheritable Class Programm
         File.Delete(Path.Combine(Dir, "logging.txt"))
     End Sub
 
+    Private Shared Function StartUi() As Control
+        Dim c As Control = Nothing
+        Dim ready As New ManualResetEvent(False)
+        Dim t As New Thread(Sub()
+                                SynchronizationContext.SetSynchronizationContext(New WindowsFormsSynchronizationContext())
+                                c = New Control()
+                                c.CreateControl()
+                                Dim tm As New Windows.Forms.Timer With {.Interval = 50}
+                                AddHandler tm.Tick, Sub() Current?.Answer()
+                                tm.Start()
+                                ready.Set()
+                                Do
+                                    Application.DoEvents()
+                                    Thread.Sleep(5)
+                                Loop
+                            End Sub) With {.IsBackground = True}
+        t.SetApartmentState(ApartmentState.STA)
+        t.Start()
+        ready.WaitOne()
+        Return c
+    End Function
+
     Public Sub New(ParamArray answers() As Object)
         For Each a In answers : Me.Answers.Enqueue(a) : Next
-        Dim ready As New ManualResetEvent(False)
-        UiThread = New Thread(Sub()
-                                  Marshal = New Control()
-                                  Marshal.CreateControl()
-                                  Dim tm As New Windows.Forms.Timer With {.Interval = 50}
-                                  AddHandler tm.Tick, AddressOf Answer
-                                  tm.Start()
-                                  ready.Set()
-                                  Do Until Stopping
-                                      Application.DoEvents()
-                                      Thread.Sleep(5)
-                                  Loop
-                              End Sub)
-        UiThread.SetApartmentState(ApartmentState.STA)
-        UiThread.Start()
-        ready.WaitOne()
+        Current = Me
         Run(Sub()
                 Form = PelsaRix.My.MyProject.Forms.FrmMain
                 Form.Show()
@@ -69,16 +75,16 @@ Public NotInheritable Class Programm
         Return String.Join(" | ", Said.Skip(n))
     End Function
 
-    Private Sub Answer(sender As Object, e As EventArgs)
+    Private Sub Answer()
         For Each f In Application.OpenForms.Cast(Of Form).Where(Function(x) x.Modal).ToArray()
             Dim text = f.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic)
             Dim box = f.Controls.OfType(Of TextBox).FirstOrDefault()
             If text IsNot Nothing Then
                 Said.Add(CStr(text.GetValue(f)))
-                f.DialogResult = If(Answers.Count > 0, CType(Answers.Dequeue(), DialogResult), DialogResult.OK)
+                f.DialogResult = If(Answers.Count > 0 AndAlso TypeOf Answers.Peek() Is DialogResult, CType(Answers.Dequeue(), DialogResult), DialogResult.OK)
             ElseIf box IsNot Nothing Then
                 Said.Add(String.Join(" ", f.Controls.OfType(Of Label).Select(Function(l) l.Text)) & " [" & box.Text & "]")
-                If Answers.Count > 0 Then box.Text = CStr(Answers.Dequeue())
+                If Answers.Count > 0 AndAlso TypeOf Answers.Peek() Is String Then box.Text = CStr(Answers.Dequeue())
                 f.DialogResult = DialogResult.OK
             End If
         Next
@@ -109,8 +115,6 @@ Public NotInheritable Class Programm
                 For Each f In Application.OpenForms.Cast(Of Form).ToArray()
                     f.Dispose()
                 Next
-                Stopping = True
             End Sub)
-        UiThread.Join()
     End Sub
 End Class

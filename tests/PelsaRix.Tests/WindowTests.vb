@@ -1,0 +1,132 @@
+Imports System.IO
+
+''' <summary>J7 timed task, J8 destination settings, J9 licence, J10 window and tray, J12 start minimized, J13 logs.</summary>
+Public Class WindowTests
+
+    Private Shared Function Start(ParamArray ini As String()) As Programm
+        Daten.Fill(3)
+        Programm.Ini(SyncSettings.Concat(ini).Concat(Source(1, "SQL", 0)).Concat(Source(2, "ODBC", 1)).ToArray())
+        Return New Programm()
+    End Function
+
+    Private Shared Function Zustand(p As Programm) As String
+        Return p.Run(Function() p.Form.Visible & "|" & p.Form.WindowState.ToString() & "|" & p.Form.NotifyIcon1.Visible)
+    End Function
+
+    Private Shared Sub Warte(bis As Func(Of Boolean))
+        Dim Ende = Now.AddSeconds(20)
+        While Not bis() And Now < Ende
+            Threading.Thread.Sleep(100)
+        End While
+    End Sub
+
+    <Fact>
+    Public Sub Timed_task_counts_down_and_syncs_every_saved_database_when_licensed()
+        Using p = Start("StarteTimer=1")
+            Assert.False(p.Run(Function() p.Form.Button4.Visible Or p.Form.BackgroundWorker1.IsBusy))
+            p.Run(Sub()
+                      PelsaRix.mdlMain.Trial = False
+                      p.Form.Button4.Visible = True
+                  End Sub)
+            p.Click(p.Form.Button4)
+            Assert.Equal("Stoppe Task|900 Sekunden", p.Run(Function() p.Form.Button4.Text & "|" & p.Form.Label20.Text))
+            Warte(Function() p.Run(Function() p.Form.Label20.Text) <> "900 Sekunden")
+            Assert.Matches("^8\d\d Sekunden$", p.Run(Function() p.Form.Label20.Text))
+            p.Click(p.Form.Button4)
+            Warte(Function() Not p.Run(Function() p.Form.BackgroundWorker1.IsBusy))
+            Assert.Empty(Rows())
+            PelsaRix.mdlMain.Write_INI("Settings", "InterVal", "0")
+            p.Click(p.Form.Button4)
+            Warte(Function() Rows().Count = 6)
+            p.Click(p.Form.Button4)
+            Warte(Function() Not p.Run(Function() p.Form.BackgroundWorker1.IsBusy))
+            Assert.Equal("Starte Task|False", p.Run(Function() p.Form.Button4.Text & "|" & p.Form.Label20.Visible))
+            Assert.Equal({"1;1", "1;2", "1;3", "2;1", "2;2", "2;3"}, Rows("FromDatabase, IDNumber"))
+            PelsaRix.mdlMain.Trial = True
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Destination_settings_are_shown_saved_and_used_at_the_next_start()
+        Programm.Ini("[Settings]", "Typ=0", "Datenbank=" & Path.Combine(Programm.Dir, "fehlt.mdb"))
+        Daten.Fill(0)
+        Using p As New Programm()
+            Assert.False(p.Run(Function() p.Form.SettingsToolStripMenuItem.Visible))
+            p.Run(Sub() p.Form.SettingsToolStripMenuItem.PerformClick())
+            Dim d = p.Run(Function() PelsaRix.My.MyProject.Forms.FrmDestinationDatabase)
+            Assert.True(p.Run(Function() d.Visible And d.RadioAccess.Checked))
+            p.Run(Sub()
+                      d.RadioSQL.Checked = True : d.TextServer.Text = "127.0.0.1" : d.TextPort.Text = "3306" : d.TextDatenbank.Text = "pelsarix_sync"
+                      d.TextUser.Text = "pelsarix" : d.TextPassword.Text = "pelsarix" : d.CheckDirekt.Checked = True
+                  End Sub)
+            Assert.Equal("Einstellungen gespeichert", p.Click(d.BtnSave))
+        End Using
+        Using p As New Programm()
+            Assert.Equal({"DalmetroKontakte"}, p.Run(Function() p.Form.ComboZielTables.Items.Cast(Of String).ToArray()))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub A_wrong_or_empty_key_is_refused_and_the_machine_code_is_offered()
+        Using p As New Programm("ABCDE-FGHIJ-KLMNO-PQRST", "")
+            Assert.StartsWith(" [] | Das ist kein gültiger Produktkey", p.Click(p.Form.SeriennummerEingebenToolStripMenuItem))
+            Assert.StartsWith(" [] | Das ist kein gültiger Produktkey", p.Click(p.Form.SeriennummerEingebenToolStripMenuItem))
+            Assert.True(PelsaRix.mdlMain.Trial)
+            Assert.EndsWith("(Trial)", p.Run(Function() p.Form.Text))
+            Assert.Contains("[" & PelsaRix.mdlMain.HDDSerial & "]", p.Click(p.Form.SeriennummerAnfordernToolStripMenuItem))
+        End Using
+        Assert.DoesNotContain("Seriennummer", File.ReadAllText(Path.Combine(Programm.Dir, "system.ini")))
+    End Sub
+
+    <Fact>
+    Public Sub Window_ends_only_when_nothing_runs_and_keeps_its_position()
+        Using p = Start()
+            p.Run(Sub() p.Form.Running = True)
+            Assert.Equal("Programm kann nicht beeendet werden, da ein Task läuft", p.Click(p.Form.BtnClose))
+            Assert.Equal("Programm kann nicht beeendet werden, da ein Task läuft", p.Click(p.Form.ToolStripMenuItem5))
+            p.Run(Sub() p.Form.Close())
+            Assert.Equal("Verarbeitung läuft, Programm kann nicht beendet werden", p.Said.Last())
+            Assert.False(p.Run(Function() p.Form.IsDisposed))
+            p.Run(Sub() p.Form.Running = False)
+            Assert.Equal("Programm beeenden?", p.Click(p.Form.BtnClose))
+            p.Answers.Enqueue(DialogResult.Yes)
+            p.Run(Sub() p.Form.Location = New Drawing.Point(123, 45))
+            Assert.Equal("Programm beeenden?", p.Click(p.Form.BeendenToolStripMenuItem))
+            Warte(Function() p.Run(Function() p.Form.IsDisposed))
+            Assert.True(p.Run(Function() p.Form.IsDisposed))
+        End Using
+        Assert.Contains("Left=123", File.ReadAllLines(Path.Combine(Programm.Dir, "system.ini")))
+        Using p As New Programm()
+            Assert.Equal(New Drawing.Point(123, 45), p.Run(Function() p.Form.Location))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Minimizing_or_a_minimized_start_goes_to_the_tray_when_the_sync_database_is_reachable()
+        Using p = Start()
+            p.Click(p.Form.BtnMinimized)
+            Warte(Function() Zustand(p) = "False|Minimized|True")
+            Assert.Equal("False|Minimized|True", Zustand(p))
+        End Using
+        Using p = Start("Minimized=1")
+            Warte(Function() Zustand(p) = "False|Minimized|True")
+            Assert.Equal("False|Minimized|True", Zustand(p))
+        End Using
+        Programm.Sql(Programm.MariaDB, "DROP DATABASE pelsarix_sync")
+        Using p As New Programm()
+            Assert.Equal("True|Normal|False", Zustand(p))
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub Sync_lines_go_to_logging_txt_and_errors_to_error_txt()
+        Using p = Start()
+            p.Click(p.Run(Function() p.Form.DatabasesToolStripMenuItem.DropDownItems(2)))
+            Programm.Sql(Quelle, "DROP TABLE kontakte")
+            p.Click(p.Form.Button3)
+        End Using
+        Assert.Contains("Start Sync", File.ReadAllText(Path.Combine(Programm.Dir, "logging.txt")))
+        Assert.Contains("kontakte", File.ReadAllText(Path.Combine(Programm.Dir, "error.txt")))
+    End Sub
+
+End Class
