@@ -100,10 +100,6 @@ Public Class FrmDestinationDatabase
     End Sub
 
     Private Sub BtnCreate_Click(sender As Object, e As EventArgs) Handles BtnCreate.Click
-        If TextDatenbank.Text.Trim = "" Then
-            MsgBox("Bitte Datenbank angeben", , PKtName)
-            Exit Sub
-        End If
         Dim Erstellt As Boolean
         If RadioSQL.Checked Then
             Erstellt = CBool(mdlDatabase.CreateMSSQLDatabase(TextServer.Text, TextDatenbank.Text, TextPort.Text, TextUser.Text, TextPassword.Text, CheckDirekt.Checked))
