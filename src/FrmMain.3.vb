@@ -333,9 +333,10 @@ Partial Public Class FrmMain
                 NotifyIcon1.Visible = False
                 Me.Show()
             Else
+                ' The taskbar entry is left as it is: the hidden window has none, and under Mono
+                ' changing ShowInTaskbar here re-creates the window while it is being shown, which
+                ' hangs the start or leaves a second, empty window on the screen.
                 NotifyIcon1.Visible = True
-                ' ShowInTaskbar re-creates the window, so it is set before the window is minimized.
-                ShowInTaskbar = False
                 Me.WindowState = FormWindowState.Minimized
                 Me.Hide()
             End If

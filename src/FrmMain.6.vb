@@ -124,11 +124,9 @@ Partial Public Class FrmMain
 
     Private Sub NotifyIcon2_MouseDoubleClick(sender As Object, e As MouseEventArgs) Handles NotifyIcon1.MouseDoubleClick
         Try
-            Me.Visible = True
-            Me.WindowState = FormWindowState.Normal
+            ' Restores the window as Öffnen does, and hides the tray icon until the next minimize.
+            ToolStripMenuItem3_Click(sender, e)
             NotifyIcon1.Visible = False
-            Me.ShowInTaskbar = True
-            Me.Show()
         Catch ex As Exception
             ' The last frame of the exception trace is this handler's own method. File name and
             ' line are only available when debug symbols are present; otherwise the line is 0.
@@ -156,10 +154,16 @@ Partial Public Class FrmMain
 
     Private Sub ToolStripMenuItem3_Click(sender As Object, e As EventArgs) Handles ToolStripMenuItem3.Click
         ' The restore runs only when the form is not already in the Normal state. Minimizing hid
-        ' the form (Form1_Resize), so it is shown again, as the tray double-click does.
+        ' the form (Form1_Resize), so it is shown again. Under Mono the window manager restores the
+        ' window only after this call; until then the form still reads as minimized and
+        ' Form1_Resize would hide it again, so it is shown once that has happened.
         If Me.WindowState <> FormWindowState.Normal Then
             Me.WindowState = FormWindowState.Normal
             Me.ShowInTaskbar = True
+            Dim Bis As Date = Now.AddSeconds(2)
+            Do While Me.WindowState = FormWindowState.Minimized And Now < Bis
+                Application.DoEvents()
+            Loop
             Me.Show()
         End If
     End Sub

@@ -1,3 +1,4 @@
+Imports System.Diagnostics
 Imports System.IO
 
 ''' <summary>J7 timed task, J8 destination settings, J9 licence, J10 window and tray, J12 start minimized, J13 logs.</summary>
@@ -102,19 +103,52 @@ Public Class WindowTests
     End Sub
 
     <Fact>
-    Public Sub Minimizing_or_a_minimized_start_goes_to_the_tray_when_the_sync_database_is_reachable()
+    Public Sub Minimizing_goes_to_the_tray_and_Oeffnen_or_a_double_click_brings_the_window_back()
         Using p = Start()
             p.Click(p.Form.BtnMinimized)
             Warte(Function() Zustand(p) = "False|Minimized|True")
             Assert.Equal("False|Minimized|True", Zustand(p))
-        End Using
-        Using p = Start("Minimized=1")
+            p.Click(p.Form.ToolStripMenuItem3)
+            Threading.Thread.Sleep(1000)
+            Assert.Equal("True|Normal|True", Zustand(p))
+            p.Click(p.Form.BtnMinimized)
             Warte(Function() Zustand(p) = "False|Minimized|True")
-            Assert.Equal("False|Minimized|True", Zustand(p))
+            p.Run(Sub() GetType(NotifyIcon).GetMethod("OnMouseDoubleClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).
+                      Invoke(p.Form.NotifyIcon1, {New MouseEventArgs(MouseButtons.Left, 2, 0, 0, 0)}))
+            Threading.Thread.Sleep(1000)
+            Assert.Equal("True|Normal|False", Zustand(p))
         End Using
+        Programm.Ini(SyncSettings.Concat({"Minimized=1"}).ToArray())
         Programm.Sql(Programm.MariaDB, "DROP DATABASE pelsarix_sync")
         Using p As New Programm()
             Assert.Equal("True|Normal|False", Zustand(p))
+        End Using
+    End Sub
+
+    Private Shared Function Xwininfo(args As String) As String
+        Using x = Process.Start(New ProcessStartInfo("xwininfo", args) With {.UseShellExecute = False, .RedirectStandardOutput = True})
+            Return x.StandardOutput.ReadToEnd()
+        End Using
+    End Function
+
+    ''' <summary>The map states of the X windows that bear the main window's title.</summary>
+    Private Shared Function Fenster() As List(Of String)
+        Return Xwininfo("-root -tree").Split(CChar(vbLf)).Where(Function(l) l.Contains("(Trial)""")).
+            Select(Function(l) Xwininfo("-id " & l.Trim().Split(" "c)(0)).Split(CChar(vbLf)).First(Function(m) m.Contains("Map State")).Trim()).ToList()
+    End Function
+
+    <Fact>
+    Public Sub Started_with_Minimized_the_program_shows_no_window_when_the_sync_database_is_reachable()
+        Daten.Fill(0)
+        ' The exe's own folder; the test assemblies run from a shadow copy.
+        Dim bin = AppDomain.CurrentDomain.BaseDirectory
+        File.WriteAllLines(Path.Combine(bin, "system.ini"), SyncSettings)
+        Using pr = Process.Start(New ProcessStartInfo("mono", "PelsaRix.exe /Minimized") With {.WorkingDirectory = bin, .UseShellExecute = False})
+            Warte(Function() Fenster().Count > 0)
+            Threading.Thread.Sleep(3000)
+            Dim states = Fenster()
+            pr.Kill()
+            Assert.Equal({"Map State: IsUnMapped"}, states)
         End Using
     End Sub
 
