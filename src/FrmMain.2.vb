@@ -317,6 +317,8 @@ Partial Public Class FrmMain
         ' This is written after a possible create and reselect, so it stores whatever the combo
         ' shows at that point.
         mdlMain.Write_INI("Database" & iniZNummer, "ZielTabelle", ComboZielTables.Text)
+        ' The target table gets Extra1 and Extra2 now, not only at the next start.
+        UpdateDataBase()
 
         'Felderzuweisung
         mdlMain.Write_INI("Database" & iniZNummer, "Feld1", ComboBox1.SelectedIndex)

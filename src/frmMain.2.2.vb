@@ -595,9 +595,9 @@ Partial Public Class frmMain
         myOleDbConnection.ConnectionString = ConnectionStrg
         myOleDbCommand.Connection = myOleDbConnection
 
-        ' Any non-empty TUserName adds the fixed prefix "smsuser.", whatever the value passed.
+        ' A table owner qualifies the table, as the sync reads it.
         If TUserName <> "" Then
-            MySelect = "SELECT * FROM " & "smsuser." & Tabelle
+            MySelect = "SELECT * FROM " & TUserName & "." & Tabelle
         Else
             ' Unlike List_Felder, the query has no row limit.
             MySelect = "SELECT * FROM " & Tabelle

@@ -51,20 +51,41 @@ Public Class SourceTests
     End Sub
 
     <Fact>
-    Public Sub Odbc_source_lists_tables_or_views_and_an_owner_reads_the_table_of_smsuser()
-        Programm.Sql(Programm.MariaDB, "CREATE DATABASE IF NOT EXISTS smsuser")
-        Programm.Sql(Programm.MariaDB, "CREATE OR REPLACE TABLE smsuser.kontakte (nr INT, kunde VARCHAR(9))")
+    Public Sub Odbc_source_lists_tables_or_views_and_an_owner_qualifies_the_table_for_mapping_and_sync()
+        Programm.Sql(Programm.MariaDB, "DROP DATABASE IF EXISTS smsuser")
         Using p = Start()
             Odbc(p, views:=True)
             p.Click(p.Form.Button1)
             Assert.Equal({"Bitte wählen", "kontakte_view"}, Items(p, p.Form.ComboTabelle))
             p.Run(Sub() p.Form.NeuToolStripMenuItem1.PerformClick())
-            Odbc(p, views:=False, owner:="smsuser")
+            Odbc(p, views:=False, title:="Besitzer", owner:="pelsarix_quelle")
             p.Click(p.Form.Button1)
             Assert.Equal({"Bitte wählen", "kontakte"}, Items(p, p.Form.ComboTabelle))
             Pick(p, p.Form.ComboTabelle, "kontakte")
-            Assert.Equal({"Bitte wählen", "nr", "kunde"}, Items(p, p.Form.ComboBox1))
+            Assert.Equal("firma", Items(p, p.Form.ComboBox1)(2))
+            p.Run(Sub()
+                      p.Form.ComboBox1.SelectedIndex = 2 : p.Form.ComboIDField.SelectedIndex = 1
+                  End Sub)
+            Assert.Equal("neue Einstellungen gespeichert", p.Click(p.Form.Button2))
+            p.Click(p.Form.Button3)
         End Using
+        Assert.Equal({"Firma 1;1", "Firma 2;2"}, Rows("Firma, IDNumber"))
+    End Sub
+
+    <Fact>
+    Public Sub A_source_saved_while_running_syncs_its_Extra_fields_at_once()
+        Using p = Start()
+            SqlServer(p, title:="Extras")
+            p.Click(p.Form.Button1)
+            Pick(p, p.Form.ComboTabelle, "kontakte")
+            p.Run(Sub()
+                      p.Form.ComboBox1.SelectedIndex = 2 : p.Form.ComboBox12.SelectedIndex = 9 : p.Form.ComboIDField.SelectedIndex = 1
+                  End Sub)
+            Assert.Equal("neue Einstellungen gespeichert", p.Click(p.Form.Button2))
+            p.Click(p.Form.Button3)
+            Assert.Equal("2", p.Run(Function() p.Form.ToolStripStatusLabel2.Text))
+        End Using
+        Assert.Equal({"Firma 1;Berlin;1", "Firma 2;Berlin;2"}, Rows("Firma, Extra1, IDNumber"))
     End Sub
 
     <Fact>
