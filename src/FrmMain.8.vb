@@ -37,7 +37,7 @@ Partial Public Class FrmMain
 
     Private Sub SeriennummerAnfordernToolStripMenuItem_Click(sender As Object, e As EventArgs) Handles SeriennummerAnfordernToolStripMenuItem.Click
         ' A key is tied to the drive serial: the user sends this machine code with the request.
-        InputBox("Bitte senden Sie diesen Maschinencode mit Ihrer Anfrage nach einer Seriennummer:", PKtName, HDDSerial)
+        InputBox("Diesen Maschinencode bitte mitsenden:", PKtName, HDDSerial)
     End Sub
 
     Private Sub PictureBox1_Click(sender As Object, e As EventArgs) Handles PictureBox1.Click

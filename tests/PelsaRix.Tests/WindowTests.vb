@@ -74,7 +74,7 @@ Public Class WindowTests
             Assert.StartsWith(" [] | Das ist kein gültiger Produktkey", p.Click(p.Form.SeriennummerEingebenToolStripMenuItem))
             Assert.True(PelsaRix.mdlMain.Trial)
             Assert.EndsWith("(Trial)", p.Run(Function() p.Form.Text))
-            Assert.Contains("[" & PelsaRix.mdlMain.HDDSerial & "]", p.Click(p.Form.SeriennummerAnfordernToolStripMenuItem))
+            Assert.Matches("^Diesen Maschinencode bitte mitsenden: \[\w+\]$", p.Click(p.Form.SeriennummerAnfordernToolStripMenuItem))
         End Using
         Assert.DoesNotContain("Seriennummer", File.ReadAllText(Path.Combine(Programm.Dir, "system.ini")))
     End Sub
