@@ -491,6 +491,9 @@ Partial Public Class FrmMain
             mdlMain.Write_INI(Me.Name, "Left", Me.Location.X)
             mdlMain.Write_INI(Me.Name, "Top", Me.Location.Y)
 
+            ' The tray icon goes first: under Mono a visible one, left to the finalizer, can keep
+            ' the process from ending.
+            NotifyIcon1.Visible = False
             Application.Exit()
         End If
     End Sub

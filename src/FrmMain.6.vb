@@ -165,6 +165,9 @@ Partial Public Class FrmMain
                 Application.DoEvents()
             Loop
             Me.Show()
+            ' Mono paints the menu bar while the window is still hidden, and that paint stays
+            ' blank, so it is painted again now that the window shows.
+            MenuStrip1.Invalidate()
         End If
     End Sub
 

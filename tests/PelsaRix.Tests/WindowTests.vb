@@ -102,15 +102,41 @@ Public Class WindowTests
         End Using
     End Sub
 
+    ''' <summary>The dark pixels on the screen where the menu bar shows Datei and Datenbanken.</summary>
+    Private Shared Function MenuBarInk(p As Programm) As Integer
+        Return p.Run(Function()
+                         Dim r = p.Form.MenuStrip1.RectangleToScreen(New Drawing.Rectangle(0, 0, 200, 20))
+                         Using b As New Drawing.Bitmap(r.Width, r.Height)
+                             Using g = Drawing.Graphics.FromImage(b)
+                                 g.CopyFromScreen(r.Location, Drawing.Point.Empty, r.Size)
+                             End Using
+                             Return Enumerable.Range(0, r.Width * r.Height).Count(Function(i) b.GetPixel(i Mod r.Width, i \ r.Width).GetBrightness() < 0.3)
+                         End Using
+                     End Function)
+    End Function
+
+    <Fact>
+    Public Sub Pressing_the_title_bar_keeps_the_program_running()
+        Using p = Start()
+            For Each c As Control In {p.Form.Panel1, p.Form.Label36}
+                p.Run(Sub() GetType(Control).GetMethod("OnMouseDown", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).
+                          Invoke(c, {New MouseEventArgs(MouseButtons.Left, 1, 5, 5, 0)}))
+            Next
+            Assert.True(p.Run(Function() p.Form.Visible))
+        End Using
+    End Sub
+
     <Fact>
     Public Sub Minimizing_goes_to_the_tray_and_Oeffnen_or_a_double_click_brings_the_window_back()
         Using p = Start()
             p.Click(p.Form.BtnMinimized)
             Warte(Function() Zustand(p) = "False|Minimized|True")
             Assert.Equal("False|Minimized|True", Zustand(p))
+            p.Run(Sub() p.Form.ContextMenuStrip1.Show(New Drawing.Point(900, 900)))
             p.Click(p.Form.ToolStripMenuItem3)
             Threading.Thread.Sleep(1000)
             Assert.Equal("True|Normal|True", Zustand(p))
+            Assert.True(MenuBarInk(p) > 0, "the menu bar is blank")
             p.Click(p.Form.BtnMinimized)
             Warte(Function() Zustand(p) = "False|Minimized|True")
             p.Run(Sub() GetType(NotifyIcon).GetMethod("OnMouseDoubleClick", Reflection.BindingFlags.Instance Or Reflection.BindingFlags.NonPublic).
