@@ -49,8 +49,8 @@ Partial Public Class FrmMain
                 e.Cancel = True
                 Exit Do
             Else
-                ' Every exception is swallowed and the loop goes on, so RunWorkerCompleted sees an
-                ' error only if the INI read before the loop throws.
+                ' Every exception is written to the error log and the loop goes on, so
+                ' RunWorkerCompleted sees an error only if the INI read before the loop throws.
                 Try
 
                     'Programm zum abarbeiten der einzellnen Datenbanken
@@ -75,6 +75,7 @@ Partial Public Class FrmMain
                     End If
 
                 Catch ex As Exception
+                    WriteErrorLogFile("BackgroundWorker1_DoWork", "", "", ex.Message)
                 End Try
             End If
         Loop

@@ -238,8 +238,8 @@ Partial Public Class FrmMain
 
         MyInterVal = CInt(Val(Get_InI("Settings", "InterVal", "15")))
         If MyInterVal < 5 Then
-            MyInterVal = 2
-            Write_INI("Settings", "InterVal", "2")
+            MyInterVal = 5
+            Write_INI("Settings", "InterVal", "5")
         End If
 
         SyncerConnectionStrg = CreateSyncConnectionStrg()

@@ -187,7 +187,8 @@ Partial Public Class FrmMain
                     If ClearTable Then ' Alle Einträge die aus dieser Datenbank stammen löschen
                         Dim CmdDelete As New OleDbCommand("", SyncConnection)
                         CmdDelete.Parameters.AddWithValue("?", DataBaseNumber)
-                        ExeCuteQuery("Delete From [" & KontaktName & "] where ([FromDatabase] IN (?));", CmdDelete)
+                        ' When the delete fails, the rows are matched by ID as without ClearTable.
+                        ClearTable = ExeCuteQuery("Delete From [" & KontaktName & "] where ([FromDatabase] IN (?));", CmdDelete)
                     End If
 
                     odbcDR = cmd.ExecuteReader()
@@ -387,12 +388,14 @@ Partial Public Class FrmMain
                                 Else
                                     WriteErrorLogFile(methodName, ExtractFileName(fileName), CStr(lineNumber), ex.Message)
                                 End If
+                                ' The row could not be read whole, and its ID comes last, so it is
+                                ' not written.
+                                SQLStrg2 = ""
                             End Try
 
-                            ' Processing continues here even after the catch above, using whatever
-                            ' fields were collected before the failure. A row whose only non-empty
-                            ' value is the ID is skipped, because the ID adds to ValueStrg1 but
-                            ' not to SQLStrg2.
+                            ' A row that failed above is skipped, and so is a row whose only
+                            ' non-empty value is the ID, because the ID adds to ValueStrg1 but not
+                            ' to SQLStrg2.
                             If ValueStrg1 <> "" And SQLStrg2 <> "" Then
                                 ValueStrg1 = AppendText(ValueStrg1, CStr(DataBaseNumber), ",", False)
                                 FieldStrg1 = AppendText(FieldStrg1, CStr("FromDatabase"), ",", False)
@@ -487,16 +490,17 @@ Partial Public Class FrmMain
                     ' the source lookup, and UseDelete=1.
                     If VIDNumber >= 0 And IDNrFldName <> "" And UseDelete = "1" Then
                         WriteLogFile("Lösche nicht mehr Existierende Datensätze")
-                        ' Any exception ends the delete pass without a log entry, and RtrnValue
-                        ' still becomes True.
+                        ' Any exception ends the delete pass with an entry in the error log, and
+                        ' RtrnValue still becomes True.
                         Try
 
                             Dim cmdReadSAP As New System.Data.OleDb.OleDbCommand
                             Dim ReadCmdSAPrdr As OleDbDataReader
                             cmdReadSAP.Connection = SyncConnection
-                            ' Every local row is checked against this source, whatever its
-                            ' FromDatabase value.
-                            cmdReadSAP.CommandText = "SELECT * FROM " & KontaktName
+                            ' Only the local rows that came from this database are checked
+                            ' against this source.
+                            cmdReadSAP.CommandText = "SELECT * FROM " & KontaktName & " WHERE FromDatabase = ?"
+                            cmdReadSAP.Parameters.AddWithValue("?", DataBaseNumber)
                             WriteLogFile("MSSQL-SQL: " & cmdReadSAP.CommandText)
                             ReadCmdSAPrdr = cmdReadSAP.ExecuteReader()
                             If ReadCmdSAPrdr.HasRows Then
@@ -516,14 +520,17 @@ Partial Public Class FrmMain
                                         WriteLogFile("Suche-SQL: " & SQLStrg3)
                                         Using command3 As New OdbcCommand(SQLStrg3, My_Connection)
                                             Using OdbcReader3 As OdbcDataReader = command3.ExecuteReader()
-                                                ' A missing source row removes the ID both from
-                                                ' KontaktName and from the table named KontaktName &
-                                                ' "_Sync".
+                                                ' A missing source row removes the ID of this
+                                                ' database from KontaktName, and the ID from the
+                                                ' table named KontaktName & "_Sync"; where that
+                                                ' table is missing, the error is logged and the
+                                                ' pass goes on.
                                                 If Not (OdbcReader3.HasRows) Then 'Kontakt ist nicht mehr vorhanden, deshalb kann es gelöscht werden
                                                     Dim DeleteSQL As String
-                                                    DeleteSQL = "DELETE FROM " & KontaktName & " WHERE IDNumber = " & IDNumber
+                                                    DeleteSQL = "DELETE FROM " & KontaktName & " WHERE IDNumber = " & IDNumber & " AND FromDatabase = ?"
                                                     WriteLogFile("Delete-SQL: " & DeleteSQL)
                                                     Using deleteCommand As OleDbCommand = New OleDbCommand(DeleteSQL, SyncConnection)
+                                                        deleteCommand.Parameters.AddWithValue("?", DataBaseNumber)
                                                         deleteCommand.ExecuteNonQuery()
                                                     End Using
 
@@ -531,7 +538,7 @@ Partial Public Class FrmMain
                                                     DeleteSQL2 = "DELETE FROM " & KontaktName & "_Sync WHERE IDNumber = " & IDNumber
                                                     WriteLogFile("Delete-SQL: " & DeleteSQL2)
                                                     Using deleteCommand2 As OleDbCommand = New OleDbCommand(DeleteSQL2, SyncConnection)
-                                                        deleteCommand2.ExecuteNonQuery()
+                                                        ExeCuteQuery(DeleteSQL2, deleteCommand2)
                                                     End Using
                                                     WriteLogFile("ID: " & IDNumber & " gelöscht")
                                                 End If
@@ -542,7 +549,7 @@ Partial Public Class FrmMain
 
                             End If
                         Catch ex As Exception
-
+                            WriteErrorLogFile("SyncronisiereDataBaseODBC", "", "", ex.Message)
                         End Try
 
                     End If
@@ -552,6 +559,8 @@ Partial Public Class FrmMain
                     ' This is reached even when the loop stopped early for trial or cancel.
                     RtrnValue = True
                 Catch ex As Exception
+                    My_Connection.Close()
+                    SyncConnection.Close()
                     Dim trace = New StackTrace(ex, True)
                     Dim frame = trace.GetFrame(trace.FrameCount - 1)
                     Dim lineNumber = frame.GetFileLineNumber()
@@ -671,8 +680,8 @@ Partial Public Class FrmMain
     End Sub
 
     Private Sub TextBox2_KeyPress(sender As Object, e As KeyPressEventArgs) Handles TextBox2.KeyPress
-        ' Characters outside '0' to '9' are marked handled and never reach the box.
-        If Asc(e.KeyChar) < 48 Or Asc(e.KeyChar) > 57 Then e.Handled = True
+        ' Characters outside '0' to '9', except Backspace, are marked handled and never reach the box.
+        If (Asc(e.KeyChar) < 48 Or Asc(e.KeyChar) > 57) And e.KeyChar <> ControlChars.Back Then e.Handled = True
     End Sub
 
     Private Sub TextBox2_TextChanged(sender As Object, e As EventArgs) Handles TextBox2.TextChanged

@@ -139,8 +139,8 @@ Partial Public Class frmMain
         MyInterVal = Val(Get_InI("Settings", "InterVal", "15"))
         ' Mindestabfrage
         If MyInterVal < 5 Then
-            MyInterVal = 2
-            Write_INI("Settings", "InterVal", "2")
+            MyInterVal = 5
+            Write_INI("Settings", "InterVal", "5")
         End If
 
         Application.DoEvents()

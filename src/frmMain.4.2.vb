@@ -134,28 +134,33 @@ Partial Public Class frmMain
                         End If
 
                     Next
-                    ' The field combos are set by index next. Any index other than -1 throws
-                    ' unless that combo already holds that many items.
+                    ' The field combos are set by index next. An index at or above the item
+                    ' count (the table is no longer listed, or has fewer columns now) leaves that
+                    ' combo unselected.
                     Application.DoEvents()
                     ' Field mappings are stored as positions, not column names. If the source
-                    ' columns were reordered, the same index maps a different column, and an index
-                    ' at or above the item count throws. The default -1 clears the selection.
-                    ComboBox1.SelectedIndex = CInt(Val(Get_InI("Database" & DataBaseNumber, "Feld1", "-1")))
-                    ComboBox2.SelectedIndex = CInt(Val(Get_InI("Database" & DataBaseNumber, "Feld2", "-1")))
-                    ComboBox3.SelectedIndex = CInt(Val(Get_InI("Database" & DataBaseNumber, "Feld3", "-1")))
-                    ComboBox4.SelectedIndex = CInt(Val(Get_InI("Database" & DataBaseNumber, "Feld4", "-1")))
-                    ComboBox5.SelectedIndex = CInt(Val(Get_InI("Database" & DataBaseNumber, "Feld5", "-1")))
-                    ComboBox6.SelectedIndex = CInt(Val(Get_InI("Database" & DataBaseNumber, "Feld6", "-1")))
-                    ComboBox7.SelectedIndex = CInt(Val(Get_InI("Database" & DataBaseNumber, "Feld7", "-1")))
-                    ComboBox8.SelectedIndex = CInt(Val(Get_InI("Database" & DataBaseNumber, "Feld8", "-1")))
-                    ComboBox9.SelectedIndex = CInt(Val(Get_InI("Database" & DataBaseNumber, "Feld9", "-1")))
-                    ComboBox10.SelectedIndex = CInt(Val(Get_InI("Database" & DataBaseNumber, "Feld10", "-1")))
-                    ComboBox11.SelectedIndex = CInt(Val(Get_InI("Database" & DataBaseNumber, "Feld11", "-1")))
-                    ComboBox12.SelectedIndex = CInt(Val(Get_InI("Database" & DataBaseNumber, "Feld12", "-1")))
-                    ComboBox13.SelectedIndex = CInt(Val(Get_InI("Database" & DataBaseNumber, "Feld13", "-1")))
+                    ' columns were reordered, the same index maps a different column. The default
+                    ' -1 clears the selection.
+                    Dim FeldIndex = Function(cmb As ComboBox, Schluessel As String) As Integer
+                                        Dim Index As Integer = CInt(Val(Get_InI("Database" & DataBaseNumber, Schluessel, "-1")))
+                                        Return If(Index < cmb.Items.Count, Index, -1)
+                                    End Function
+                    ComboBox1.SelectedIndex = FeldIndex(ComboBox1, "Feld1")
+                    ComboBox2.SelectedIndex = FeldIndex(ComboBox2, "Feld2")
+                    ComboBox3.SelectedIndex = FeldIndex(ComboBox3, "Feld3")
+                    ComboBox4.SelectedIndex = FeldIndex(ComboBox4, "Feld4")
+                    ComboBox5.SelectedIndex = FeldIndex(ComboBox5, "Feld5")
+                    ComboBox6.SelectedIndex = FeldIndex(ComboBox6, "Feld6")
+                    ComboBox7.SelectedIndex = FeldIndex(ComboBox7, "Feld7")
+                    ComboBox8.SelectedIndex = FeldIndex(ComboBox8, "Feld8")
+                    ComboBox9.SelectedIndex = FeldIndex(ComboBox9, "Feld9")
+                    ComboBox10.SelectedIndex = FeldIndex(ComboBox10, "Feld10")
+                    ComboBox11.SelectedIndex = FeldIndex(ComboBox11, "Feld11")
+                    ComboBox12.SelectedIndex = FeldIndex(ComboBox12, "Feld12")
+                    ComboBox13.SelectedIndex = FeldIndex(ComboBox13, "Feld13")
 
-                    ComboIDField.SelectedIndex = CInt(Val(Get_InI("Database" & DataBaseNumber, "IDFeld", "-1")))
-                    ComboSortField.SelectedIndex = CInt(Val(Get_InI("Database" & DataBaseNumber, "SortierFeld", "-1")))
+                    ComboIDField.SelectedIndex = FeldIndex(ComboIDField, "IDFeld")
+                    ComboSortField.SelectedIndex = FeldIndex(ComboSortField, "SortierFeld")
 
                     TextExt1.Text = Get_InI("Database" & DataBaseNumber, "Firma", "")
                     TextExt2.Text = Get_InI("Database" & DataBaseNumber, "Nachname", "")

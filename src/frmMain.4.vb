@@ -93,7 +93,7 @@ Partial Public Class FrmMain
 
         WriteLogFile(Tabellenname)
         Connectionstrdest = CreateSyncConnectionStrg()
-        WriteLogFile(Connectionstrdest)
+        WriteLogFile(OhnePasswort(Connectionstrdest))
         'check Tabelle mit Spalte 1.Datensatz existiert
         TabelleVorhanden = DbTableExists(Tabellenname, Connectionstrdest)
 
@@ -190,13 +190,14 @@ Partial Public Class FrmMain
                     ' source reader has not been started yet.
                     connection.Open()
 
-                    WriteLogFile(Connectionstring)
-                    WriteLogFile(Connectionstrdest)
+                    WriteLogFile(OhnePasswort(Connectionstring))
+                    WriteLogFile(OhnePasswort(Connectionstrdest))
 
                     If Deleted Then ' Alle Einträge die aus dieser Datenbank stammen löschen
                         Dim CmdDelete As New OleDbCommand("", connection2)
                         CmdDelete.Parameters.AddWithValue("?", DataBaseNumber)
-                        ExeCuteQuery("Delete From [" & Tabellenname & "] where ([FromDatabase] IN (?));", CmdDelete)
+                        ' When the delete fails, the rows are matched by ID as without Deleted.
+                        Deleted = ExeCuteQuery("Delete From [" & Tabellenname & "] where ([FromDatabase] IN (?));", CmdDelete)
                     End If
 
                     'Daten per Reader um gesamte Tabelle auslesen
@@ -367,8 +368,9 @@ Partial Public Class FrmMain
                                 End If
                             Catch ex As Exception
                                 ' When building one row fails, the error is logged and the loop
-                                ' goes on with the next step. The fields gathered before the
-                                ' failure stay in the strings and can still be written below.
+                                ' goes on with the next row. The row is not written: its ID comes
+                                ' last, so it was not read.
+                                SortierFeldOneSortierFeldWert = ""
                                 Dim st As New StackTrace(ex, True)
                                 ' Get the top stack frame
                                 Dim sf As StackFrame = st.GetFrame(st.FrameCount - 1)
@@ -482,6 +484,8 @@ Partial Public Class FrmMain
                     connection2.Close()
                     SyncronisiereDataBase = True
                 Catch ex As Exception
+                    connection.Close()
+                    connection2.Close()
                     Dim st As New StackTrace(ex, True)
                     ' Get the top stack frame
                     Dim sf As StackFrame = st.GetFrame(st.FrameCount - 1)

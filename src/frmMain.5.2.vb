@@ -122,7 +122,7 @@ Partial Public Class frmMain
                                 InsertString = "Delete From [" & Destination & "] where ([FromDatabase] IN (" & CStr(DataBaseNumber) & "));"
                             End If
                             DbCommand.Connection = dbConnect
-                            ExeCuteQuery(InsertString, DbCommand)
+                            FieldDelete = ExeCuteQuery(InsertString, DbCommand)
                         Catch ex As Exception
                             Dim st As StackTrace = New StackTrace(ex, True)
                             Dim sf As StackFrame = st.GetFrame(st.FrameCount - 1)
@@ -297,6 +297,7 @@ Partial Public Class frmMain
                                 Else
                                     WriteErrorLogFile(sMethod, ExtractFileName(sFile), iLine, ex.Message)
                                 End If
+                                UpdateField = "" ' Die Zeile wurde nicht ganz gelesen und wird nicht eingetragen
                             End Try
 
 
@@ -352,6 +353,8 @@ Partial Public Class frmMain
 
                     SyncSuccessful = True
                 Catch ex As Exception
+                    ODbcConnection.Close()
+                    dbConnect.Close()
                     Dim st As StackTrace = New StackTrace(ex, True)
                     Dim sf As StackFrame = st.GetFrame(st.FrameCount - 1)
                     Dim iLine As Integer = sf.GetFileLineNumber()

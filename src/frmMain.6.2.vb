@@ -288,9 +288,9 @@ Partial Public Class frmMain
     End Sub
 
     Private Sub TextBox2_KeyPress_1(ByVal sender As Object, ByVal e As System.Windows.Forms.KeyPressEventArgs)
-        ' Only the characters 0 to 9 (codes 48 to 57) are accepted; every other character, control
-        ' characters included, is discarded.
-        If Asc(e.KeyChar) < 48 Or Asc(e.KeyChar) > 57 Then
+        ' Only the characters 0 to 9 (codes 48 to 57) and Backspace are accepted; every other
+        ' character is discarded.
+        If (Asc(e.KeyChar) < 48 Or Asc(e.KeyChar) > 57) And e.KeyChar <> ControlChars.Back Then
             e.Handled = True
         End If
     End Sub

@@ -100,7 +100,7 @@ Module mdlDatabase
     ''' </summary>
     Public Function TestConnectionODBC(DSNStrg As String) As Boolean
         Dim con As New OdbcConnection(DSNStrg)
-        WriteLogFile(DSNStrg)
+        WriteLogFile(OhnePasswort(DSNStrg))
         Try
             con.Open()
             con.Close()
@@ -314,6 +314,7 @@ Module mdlDatabase
             End If
             con.Close()
         Catch ex As Exception
+            con.Close()
             Dim trace As New StackTrace(ex, True)
             ' The last frame of an exception trace is the method that caught it, so the reported
             ' method and line are inside this function. File name and line are only filled when
@@ -354,6 +355,7 @@ Module mdlDatabase
             End If
             con.Close()
         Catch ex As Exception
+            con.Close()
             Dim trace As New StackTrace(ex, True)
             Dim frame As StackFrame = trace.GetFrame(trace.FrameCount - 1)
             Dim lineNumber As Integer = frame.GetFileLineNumber()
@@ -398,6 +400,7 @@ Module mdlDatabase
             End If
             con.Close()
         Catch ex As Exception
+            con.Close()
             Dim trace As New StackTrace(ex, True)
             Dim frame As StackFrame = trace.GetFrame(trace.FrameCount - 1)
             Dim lineNumber As Integer = frame.GetFileLineNumber()
@@ -459,6 +462,7 @@ Module mdlDatabase
             End If
             con.Close()
         Catch ex As Exception
+            con.Close()
             Dim trace As New StackTrace(ex, True)
             Dim frame As StackFrame = trace.GetFrame(trace.FrameCount - 1)
             Dim lineNumber As Integer = frame.GetFileLineNumber()
@@ -497,6 +501,7 @@ Module mdlDatabase
             End If
             con.Close()
         Catch ex As Exception
+            con.Close()
             Dim trace As New StackTrace(ex, True)
             Dim frame As StackFrame = trace.GetFrame(trace.FrameCount - 1)
             Dim lineNumber As Integer = frame.GetFileLineNumber()
@@ -536,7 +541,7 @@ Module mdlDatabase
     Public Function TestConnection(ConnectionStrg As String) As Boolean
         ' An empty string returns False without logging or attempting a connection.
         If ConnectionStrg = "" Then Return False
-        WriteLogFile(ConnectionStrg)
+        WriteLogFile(OhnePasswort(ConnectionStrg))
         Dim testCon As OleDbConnection
         testCon = New OleDbConnection(ConnectionStrg)
         Try
@@ -548,6 +553,14 @@ Module mdlDatabase
         End Try
         testCon.Close()
 
+    End Function
+
+    ''' <summary>
+    ''' The connection string as it may go to the log: each password value (PWD, Password, Jet
+    ''' OLEDB:Database Password) is replaced by ***.
+    ''' </summary>
+    Public Function OhnePasswort(ConnectionStrg As String) As String
+        Return System.Text.RegularExpressions.Regex.Replace(ConnectionStrg, "(PWD|Password)\s*=[^;]*", "$1=***", System.Text.RegularExpressions.RegexOptions.IgnoreCase)
     End Function
 #End Region
 
@@ -628,6 +641,7 @@ Module mdlDatabase
                     WriteErrorLogFile(methodName, ExtractFileName(fileName), CStr(lineNumber), ex.Message)
                 End If
                 SearchKontakte = 0
+                con.Close()
                 Exit Function
             End Try
             con.Close()
@@ -694,6 +708,7 @@ Module mdlDatabase
             Con.Close()
 
         Catch ex As Exception
+            Con.Close()
             Return ""
         End Try
         Return TableName
@@ -751,6 +766,7 @@ Module mdlDatabase
             Con.Close()
             CreateDalmetroDataTable = True
         Catch ex As Exception
+            Con.Close()
             CreateDalmetroDataTable = False
         End Try
 
@@ -780,6 +796,7 @@ Module mdlDatabase
             Con.Close()
             CreateLastSyncTable = True
         Catch ex As Exception
+            Con.Close()
             CreateLastSyncTable = False
         End Try
 
@@ -821,7 +838,7 @@ Module mdlDatabase
             Con.Close()
             DbFieldExists = True
         Catch ex As Exception
-
+            Con.Close()
             DbFieldExists = False
 
         End Try
@@ -849,7 +866,7 @@ Module mdlDatabase
             Con.Close()
             DbTableExists = True
         Catch ex As Exception
-
+            Con.Close()
             DbTableExists = False
 
         End Try

@@ -40,6 +40,7 @@ Public Class SourceTests
         Using p = Start()
             SqlServer(p)
             Assert.Equal("", p.Click(p.Form.Button1))
+            Assert.DoesNotMatch("(?i)(PWD|Password)=pelsarix", File.ReadAllText(Path.Combine(Programm.Dir, "logging.txt")))
             Assert.Equal({"Bitte wählen", "kontakte"}, Items(p, p.Form.ComboTabelle))
             Assert.True(p.Run(Function() p.Form.Button2.Enabled And Not p.Form.CmbConnection.Enabled))
             Pick(p, p.Form.ComboTabelle, "kontakte")

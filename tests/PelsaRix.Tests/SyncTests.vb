@@ -38,6 +38,10 @@ Public Class SyncTests
             Assert.Equal("0/3", Sync(p, 2))
             Assert.Equal({"Firma 1;1;1", "Firma 2;1;2", "Firma 3;1;3", "Firma 1;2;1", "Firma 2 neu;2;2", "Firma 3;2;3"}, Rows("Firma, FromDatabase, IDNumber"))
             Assert.Contains("P: Tel. 030 / 1234-1", Rows("Telefon_Privat"))
+            Programm.Sql(Quelle, "ALTER TABLE kontakte DROP COLUMN email")
+            Assert.Equal("0/0", Sync(p, 2))
+            Assert.Equal("0/0", Sync(p, 1))
+            Assert.Equal(6, Rows().Count)
         End Using
     End Sub
 
@@ -87,12 +91,13 @@ Public Class SyncTests
     End Sub
 
     <Fact>
-    Public Sub Use_delete_removes_rows_gone_at_the_odbc_source()
-        Using p = Start(3, Source(1, "ODBC", 1, "IDFeld=1|UseDelete=1|IDFeldName=id"))
+    Public Sub Use_delete_removes_the_rows_of_that_source_gone_at_the_odbc_source()
+        Using p = Start(3, Source(1, "SQL", 0), Source(2, "ODBC", 1, "IDFeld=1|UseDelete=1|IDFeldName=id"))
             Assert.Equal("3/0", Sync(p, 1))
-            Programm.Sql(Quelle, "DELETE FROM kontakte WHERE id = 2")
-            Assert.Equal("0/2", Sync(p, 1))
-            Assert.Equal({"1;1", "1;3"}, Rows("FromDatabase, IDNumber"))
+            Assert.Equal("3/0", Sync(p, 2))
+            Programm.Sql(Quelle, "DELETE FROM kontakte WHERE id > 1")
+            Assert.Equal("0/1", Sync(p, 2))
+            Assert.Equal({"1;1", "1;2", "1;3", "2;1"}, Rows("FromDatabase, IDNumber"))
         End Using
     End Sub
 
