@@ -4,7 +4,7 @@ Imports System.Data.SqlClient
 
 #End Region
 
-Partial Public Class frmMain
+Partial Public Class FrmMain
     Inherits System.Windows.Forms.Form
 
     ''' <summary>

@@ -1,7 +1,7 @@
 Imports System.Data.Odbc
 Imports System.Data.OleDb
 
-Partial Public Class frmMain
+Partial Public Class FrmMain
     Inherits Form
 
     Private Function SyncronisiereDataBaseODBC(ByVal DataBaseNumber As Integer) As Boolean

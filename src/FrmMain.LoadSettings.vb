@@ -1,4 +1,4 @@
-Partial Public Class frmMain
+Partial Public Class FrmMain
     Inherits System.Windows.Forms.Form
 
     Private Sub Load_Settings(ByVal DataBaseNumber As Integer)

@@ -10,7 +10,7 @@ Imports System.IO
 Imports System.threading
 Imports Microsoft.Win32
 
-Partial Public Class frmMain
+Partial Public Class FrmMain
     Inherits System.Windows.Forms.Form
 
     Private Sub Form1_Load_1(ByVal sender As System.Object, ByVal e As System.EventArgs)

@@ -1,4 +1,4 @@
-Partial Public Class frmMain
+Partial Public Class FrmMain
     Inherits System.Windows.Forms.Form
 
     Friend WithEvents NotifyIcon2 As System.Windows.Forms.NotifyIcon
