@@ -30,10 +30,10 @@ Partial Public Class FrmMain
     Private Sub AddMenu(ByVal MyValue As String)
         'Verbindungs Menü mit Werte füllen
 
-        Dim A33ToolStripMenuItem = New System.Windows.Forms.ToolStripMenuItem() With {
+        Dim DatabaseMenuItem = New System.Windows.Forms.ToolStripMenuItem() With {
                    .Text = MyValue
                }
-        Me.DatabasesToolStripMenuItem.DropDownItems.Add(A33ToolStripMenuItem)
+        Me.DatabasesToolStripMenuItem.DropDownItems.Add(DatabaseMenuItem)
     End Sub
 
     Private Sub BackgroundWorker1_DoWork(sender As Object, e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker1.DoWork
@@ -378,11 +378,11 @@ Partial Public Class FrmMain
 
     Private Sub Button3_Click(sender As Object, e As EventArgs) Handles Button3.Click
         'Start Sync
-        Dim takt As Integer
+        Dim MyDatenbankNumber As Integer
 
         If Val(LblDataBaseNumer.Text) > 0 Then
             'Wenn Daten geöffnet sind
-            takt = CType(Val(LblDataBaseNumer.Text), Integer)
+            MyDatenbankNumber = CType(Val(LblDataBaseNumer.Text), Integer)
 
             If Button3.Text = "Start Sync" Then
 
@@ -397,15 +397,15 @@ Partial Public Class FrmMain
                 Button3.Text = "Stop Sync"
 
                 Dim NumberSelect As Integer
-                NumberSelect = CType(Val(mdlMain.Get_InI("Database" & takt, "ServerType", "")), Integer)
+                NumberSelect = CType(Val(mdlMain.Get_InI("Database" & MyDatenbankNumber, "ServerType", "")), Integer)
 
                 ' Only ServerType 1 goes to ODBC. Types 0 and 2, and a missing key (Val of an
                 ' empty string is 0), use the other sync.
                 Select Case NumberSelect
                     Case 1
-                        SyncronisiereDataBaseODBC(takt, True)
+                        SyncronisiereDataBaseODBC(MyDatenbankNumber, True)
                     Case Else
-                        SyncronisiereDataBase(takt, True)
+                        SyncronisiereDataBase(MyDatenbankNumber, True)
                 End Select
 
                 'Enabled True 
@@ -517,26 +517,26 @@ Partial Public Class FrmMain
         If ComboTabelle.Text = "" Or ComboTabelle.Text = "Bitte wählen" Then
             'nothing todo
         Else
-            Dim myconnent As String
+            Dim MyConnection As String
             If CmbConnection.Text = "" Then
                 MsgBox("Bitte Verbindungsart angeben")
             Else
                 'MySQLConnexion auslesen
 
-                myconnent = MyDataBaseConnection(CmbConnection.SelectedIndex)
+                MyConnection = MyDataBaseConnection(CmbConnection.SelectedIndex)
 
                 Select Case CmbConnection.SelectedIndex
                     Case 1
-                        If TestConnectionODBC(myconnent) = True Then
+                        If TestConnectionODBC(MyConnection) = True Then
                             'Connection Ok
-                            List_FelderODBC(myconnent, ComboTabelle.Text, TextBox9.Text)
+                            List_FelderODBC(MyConnection, ComboTabelle.Text, TextBox9.Text)
                         Else
                             MsgBox("Datenbankverbindung nicht erfolgreich")
                         End If
                     Case Else
-                        If TestConnection(myconnent) = True Then
+                        If TestConnection(MyConnection) = True Then
                             'Connection Ok
-                            List_Felder(myconnent, ComboTabelle.Text)
+                            List_Felder(MyConnection, ComboTabelle.Text)
                         Else
                             MsgBox("Datenbankverbindung nicht erfolgreich")
                         End If

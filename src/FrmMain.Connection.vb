@@ -272,15 +272,15 @@ Partial Public Class FrmMain
                 SyncDatabasePort = Get_InI("Settings", "Port", "1509")
                 SyncDatabaseUser = Get_InI("Settings", "DatabaseUser", "sa")
                 SyncDatabasePasswort = Get_InI("Settings", "DatabasePassword", "<password>")
-                Dim ComputerName As Boolean
+                Dim Direkt As Boolean
                 ' SQLDatenbankDirekt=1, or a missing key, passes True as the last argument of
                 ' CreateConnenctionSQL.
                 If Val(Get_InI("Settings", "SQLDatenbankDirekt", "1")) = 1 Then
-                    ComputerName = True
+                    Direkt = True
                 Else
-                    ComputerName = False
+                    Direkt = False
                 End If
-                Verbindung = CreateConnenctionSQL(SyncServer, SyncDatabase, SyncDatabasePort, SyncDatabaseUser, SyncDatabasePasswort, ComputerName)
+                Verbindung = CreateConnenctionSQL(SyncServer, SyncDatabase, SyncDatabasePort, SyncDatabaseUser, SyncDatabasePasswort, Direkt)
             Case 3 'Online Server als Ziel
 
         End Select
@@ -356,20 +356,20 @@ Partial Public Class FrmMain
     ''' </summary>
     Private Function MyDataBaseConnection(ByVal MyValue As Integer) As String
 
-        Dim MyBoolean As Boolean
+        Dim Direkt As Boolean
         Dim MyConn As String = ""
 
         'Authentifizierung mit
         If CheckBox1.Checked Then
-            MyBoolean = False
+            Direkt = False
         Else
-            MyBoolean = True
+            Direkt = True
         End If
         Select Case MyValue
             Case 0 'SQL_Connection                    
                 ' The argument order matches the call in CreateSyncConnectionStrg: TextBox1
                 ' server, TextBox5 database, TextBox2 port, TextBox4 user, TextBox3 password.
-                MyConn = CreateConnenctionSQL(TextBox1.Text, TextBox5.Text, TextBox2.Text, TextBox4.Text, TextBox3.Text, MyBoolean)
+                MyConn = CreateConnenctionSQL(TextBox1.Text, TextBox5.Text, TextBox2.Text, TextBox4.Text, TextBox3.Text, Direkt)
             Case 1 'ODBC-Connection
                 MyConn = CreateConnenctionODBC(TextBox15.Text, TextBox16.Text, TextBox17.Text)
             Case 2 'ACCESS Connection

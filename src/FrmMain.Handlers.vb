@@ -178,7 +178,7 @@ Partial Public Class FrmMain
             Exit Sub
         End If
         ' The connection string is looked up by combo index, so the item order (0 SQL, 1 ODBC, 2
-        ' SQLite) must match MyDataBaseConnection and both Select Case blocks.
+        ' Access) must match MyDataBaseConnection and both Select Case blocks.
         Dim MyConnection As String = MyDataBaseConnection(CmbConnection.SelectedIndex)
         Select Case CmbConnection.SelectedIndex
             Case 1     ' ODBC
@@ -187,7 +187,7 @@ Partial Public Class FrmMain
                 Else
                     MsgBox("Datenbankverbindung nicht erfolgreich")
                 End If
-            ' SQL Server and SQLite share the generic test and field listing; only ODBC also
+            ' SQL Server and Access share the generic test and field listing; only ODBC also
             ' passes the text of TextBox9.
             Case Else
 
@@ -210,7 +210,7 @@ Partial Public Class FrmMain
                 dbBox1.BringToFront()
             Case 1     ' ODBC
                 dbBox2.BringToFront()
-            Case 2     ' SQLite
+            Case 2     ' Access
                 dbBox3.BringToFront()
         End Select
 

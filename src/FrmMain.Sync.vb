@@ -32,10 +32,10 @@ Partial Public Class FrmMain
         Dim ReaderQuery As OleDbDataReader
         Dim Connectionstring As String = ""
         Dim Connectionstrdest As String
-        Dim FirmaFeldWert As String
-        Dim FirmaFeldName As String
-        Dim SortierFeldOneSortierFeldWert As String
-        Dim SortierFeldTwoSortierFeldWert As String
+        Dim ValueToInsert As String
+        Dim InsertField As String
+        Dim UpdateField As String
+        Dim UpdateString As String
         Dim DirektFeld As Boolean
         Dim Feld1 As Integer
         Dim Feld2 As Integer
@@ -214,10 +214,10 @@ Partial Public Class FrmMain
 
                             ' These four strings are reset for every row, so values from the
                             ' previous record never carry over into this row's statement.
-                            SortierFeldTwoSortierFeldWert = ""
-                            SortierFeldOneSortierFeldWert = ""
-                            FirmaFeldWert = ""
-                            FirmaFeldName = ""
+                            UpdateString = ""
+                            UpdateField = ""
+                            ValueToInsert = ""
+                            InsertField = ""
                             Try
                                 If Feld1 >= 0 Then
                                     If Not ReaderQuery.Item(Feld1).ToString() = "" Then
@@ -226,18 +226,18 @@ Partial Public Class FrmMain
                                         ' a prefix of 3 characters plus a 60-character value keeps
                                         ' the prefix and the first 47 characters of the value.
                                         Dim ExtText As String = "'" & SQLExpr(LeftStrg(Ext1 + ReaderQuery.Item(Feld1).ToString(), 50)) & "'"
-                                        FirmaFeldWert = AppendText(FirmaFeldWert, ExtText, ",", False)
-                                        FirmaFeldName = AppendText(FirmaFeldName, "Firma", ",", False)
-                                        SortierFeldOneSortierFeldWert = AppendText(SortierFeldOneSortierFeldWert, "Firma = " + ExtText, ", ", False)
+                                        ValueToInsert = AppendText(ValueToInsert, ExtText, ",", False)
+                                        InsertField = AppendText(InsertField, "Firma", ",", False)
+                                        UpdateField = AppendText(UpdateField, "Firma = " + ExtText, ", ", False)
                                     End If
                                 End If
 
                                 If Feld2 >= 0 Then
                                     If Not ReaderQuery.Item(Feld2).ToString() = "" Then
                                         Dim ExtText As String = "'" & SQLExpr(LeftStrg(Ext2 + ReaderQuery.Item(Feld2).ToString(), 50)) & "'"
-                                        FirmaFeldWert = AppendText(FirmaFeldWert, ExtText, ",", False)
-                                        FirmaFeldName = AppendText(FirmaFeldName, "Name", ",", False)
-                                        SortierFeldOneSortierFeldWert = AppendText(SortierFeldOneSortierFeldWert, "Name = " + ExtText, ", ", False)
+                                        ValueToInsert = AppendText(ValueToInsert, ExtText, ",", False)
+                                        InsertField = AppendText(InsertField, "Name", ",", False)
+                                        UpdateField = AppendText(UpdateField, "Name = " + ExtText, ", ", False)
 
                                     End If
                                 End If
@@ -245,9 +245,9 @@ Partial Public Class FrmMain
                                 If Feld3 >= 0 Then
                                     If Not ReaderQuery.Item(Feld3).ToString() = "" Then
                                         Dim ExtText As String = "'" & SQLExpr(LeftStrg(Ext3 + ReaderQuery.Item(Feld3).ToString(), 50)) & "'"
-                                        FirmaFeldWert = AppendText(FirmaFeldWert, ExtText, ",", False)
-                                        FirmaFeldName = AppendText(FirmaFeldName, "Vorname", ",", False)
-                                        SortierFeldOneSortierFeldWert = AppendText(SortierFeldOneSortierFeldWert, "Vorname = " + ExtText, ", ", False)
+                                        ValueToInsert = AppendText(ValueToInsert, ExtText, ",", False)
+                                        InsertField = AppendText(InsertField, "Vorname", ",", False)
+                                        UpdateField = AppendText(UpdateField, "Vorname = " + ExtText, ", ", False)
                                     End If
                                 End If
 
@@ -258,18 +258,18 @@ Partial Public Class FrmMain
                                         ' applies to the formatted number, not to the raw column
                                         ' text.
                                         Dim ExtText As String = "'" & SQLExpr(LeftStrg(Ext4 + Get_Telefonnumber(ReaderQuery.Item(Feld4).ToString(), SVorwahlenExist, TelefonnummernFormat, False), 50)) & "'"
-                                        FirmaFeldWert = AppendText(FirmaFeldWert, ExtText, ",", False)
-                                        FirmaFeldName = AppendText(FirmaFeldName, "Telefon_Privat", ",", False)
-                                        SortierFeldOneSortierFeldWert = AppendText(SortierFeldOneSortierFeldWert, "Telefon_Privat = " + ExtText, ", ", False)
+                                        ValueToInsert = AppendText(ValueToInsert, ExtText, ",", False)
+                                        InsertField = AppendText(InsertField, "Telefon_Privat", ",", False)
+                                        UpdateField = AppendText(UpdateField, "Telefon_Privat = " + ExtText, ", ", False)
                                     End If
                                 End If
 
                                 If Feld5 >= 0 Then
                                     If Not ReaderQuery.Item(Feld5).ToString() = "" Then
                                         Dim ExtText As String = "'" & SQLExpr(LeftStrg(Ext5 + Get_Telefonnumber(ReaderQuery.Item(Feld5).ToString(), SVorwahlenExist, TelefonnummernFormat, False), 50)) & "'"
-                                        FirmaFeldWert = AppendText(FirmaFeldWert, ExtText, ",", False)
-                                        FirmaFeldName = AppendText(FirmaFeldName, "Telefon_Geschaeft", ",", False)
-                                        SortierFeldOneSortierFeldWert = AppendText(SortierFeldOneSortierFeldWert, "Telefon_Geschaeft = " + ExtText, ", ", False)
+                                        ValueToInsert = AppendText(ValueToInsert, ExtText, ",", False)
+                                        InsertField = AppendText(InsertField, "Telefon_Geschaeft", ",", False)
+                                        UpdateField = AppendText(UpdateField, "Telefon_Geschaeft = " + ExtText, ", ", False)
                                     End If
                                 End If
 
@@ -277,45 +277,45 @@ Partial Public Class FrmMain
                                     If Not ReaderQuery.Item(Feld6).ToString() = "" Then
                                         Dim ExtText As String
                                         ExtText = "'" & SQLExpr(LeftStrg(Ext6 + Get_Telefonnumber(ReaderQuery.Item(Feld6).ToString(), SVorwahlenExist, TelefonnummernFormat, False), 50)) & "'"
-                                        FirmaFeldWert = AppendText(FirmaFeldWert, ExtText, ",", False)
-                                        FirmaFeldName = AppendText(FirmaFeldName, "Mobiltelefon1", ",", False)
-                                        SortierFeldOneSortierFeldWert = AppendText(SortierFeldOneSortierFeldWert, "Mobiltelefon1 = " + ExtText, ", ", False)
+                                        ValueToInsert = AppendText(ValueToInsert, ExtText, ",", False)
+                                        InsertField = AppendText(InsertField, "Mobiltelefon1", ",", False)
+                                        UpdateField = AppendText(UpdateField, "Mobiltelefon1 = " + ExtText, ", ", False)
                                     End If
                                 End If
 
                                 If Feld7 >= 0 Then
                                     If Not ReaderQuery.Item(Feld7).ToString() = "" Then
                                         Dim ExtText As String = "'" & SQLExpr(LeftStrg(Ext7 + Get_Telefonnumber(ReaderQuery.Item(Feld7).ToString(), SVorwahlenExist, TelefonnummernFormat, False), 50)) & "'"
-                                        FirmaFeldWert = AppendText(FirmaFeldWert, ExtText, ",", False)
-                                        FirmaFeldName = AppendText(FirmaFeldName, "Mobiltelefon2", ",", False)
-                                        SortierFeldOneSortierFeldWert = AppendText(SortierFeldOneSortierFeldWert, "Mobiltelefon2 =" + ExtText, ", ", False)
+                                        ValueToInsert = AppendText(ValueToInsert, ExtText, ",", False)
+                                        InsertField = AppendText(InsertField, "Mobiltelefon2", ",", False)
+                                        UpdateField = AppendText(UpdateField, "Mobiltelefon2 =" + ExtText, ", ", False)
                                     End If
                                 End If
 
                                 If Feld8 >= 0 Then
                                     If Not ReaderQuery.Item(Feld8).ToString() = "" Then
                                         Dim ExtText As String = "'" & SQLExpr(LeftStrg(Ext8 + ReaderQuery.Item(Feld8).ToString(), 50)) & "'"
-                                        FirmaFeldWert = AppendText(FirmaFeldWert, ExtText, ",", False)
-                                        FirmaFeldName = AppendText(FirmaFeldName, "Strasse", ",", False)
-                                        SortierFeldOneSortierFeldWert = AppendText(SortierFeldOneSortierFeldWert, "Strasse = " + ExtText, ", ", False)
+                                        ValueToInsert = AppendText(ValueToInsert, ExtText, ",", False)
+                                        InsertField = AppendText(InsertField, "Strasse", ",", False)
+                                        UpdateField = AppendText(UpdateField, "Strasse = " + ExtText, ", ", False)
                                     End If
                                 End If
 
                                 If Feld9 >= 0 Then
                                     If Not ReaderQuery.Item(Feld9).ToString() = "" Then
                                         Dim ExtText As String = "'" & SQLExpr(LeftStrg(Ext9 + ReaderQuery.Item(Feld9).ToString(), 50)) & "'"
-                                        FirmaFeldWert = AppendText(FirmaFeldWert, ExtText, ",", False)
-                                        FirmaFeldName = AppendText(FirmaFeldName, "PLZ", ",", False)
-                                        SortierFeldOneSortierFeldWert = AppendText(SortierFeldOneSortierFeldWert, "PLZ = " + ExtText, ", ", False)
+                                        ValueToInsert = AppendText(ValueToInsert, ExtText, ",", False)
+                                        InsertField = AppendText(InsertField, "PLZ", ",", False)
+                                        UpdateField = AppendText(UpdateField, "PLZ = " + ExtText, ", ", False)
                                     End If
                                 End If
 
                                 If Feld10 >= 0 Then
                                     If Not ReaderQuery.Item(Feld10).ToString() = "" Then
                                         Dim ExtText As String = "'" & SQLExpr(LeftStrg(Ext10 + ReaderQuery.Item(Feld10).ToString(), 50)) & "'"
-                                        FirmaFeldWert = AppendText(FirmaFeldWert, ExtText, ",", False)
-                                        FirmaFeldName = AppendText(FirmaFeldName, "Ort", ",", False)
-                                        SortierFeldOneSortierFeldWert = AppendText(SortierFeldOneSortierFeldWert, "Ort = " + ExtText, ", ", False)
+                                        ValueToInsert = AppendText(ValueToInsert, ExtText, ",", False)
+                                        InsertField = AppendText(InsertField, "Ort", ",", False)
+                                        UpdateField = AppendText(UpdateField, "Ort = " + ExtText, ", ", False)
                                     End If
                                 End If
 
@@ -324,44 +324,44 @@ Partial Public Class FrmMain
                                     ' written is the raw column text with Ext11 in front.
                                     If Not ValidateEmail(ReaderQuery.Item(Feld11).ToString()) = "" Then
                                         Dim ExtText As String = "'" & SQLExpr(LeftStrg(Ext11 + ReaderQuery.Item(Feld11).ToString(), 50)) & "'"
-                                        FirmaFeldWert = AppendText(FirmaFeldWert, ExtText, ",", False)
-                                        FirmaFeldName = AppendText(FirmaFeldName, "Email", ",", False)
-                                        SortierFeldOneSortierFeldWert = AppendText(SortierFeldOneSortierFeldWert, "EMail = " + ExtText, ", ", False)
+                                        ValueToInsert = AppendText(ValueToInsert, ExtText, ",", False)
+                                        InsertField = AppendText(InsertField, "Email", ",", False)
+                                        UpdateField = AppendText(UpdateField, "EMail = " + ExtText, ", ", False)
                                     End If
                                 End If
 
                                 If Feld12 >= 0 Then
                                     If Not ReaderQuery.Item(Feld12).ToString() = "" Then
                                         Dim ExtText As String = "'" & SQLExpr(LeftStrg(Ext12 + ReaderQuery.Item(Feld12).ToString(), 50)) & "'"
-                                        FirmaFeldWert = AppendText(FirmaFeldWert, ExtText, ",", False)
-                                        FirmaFeldName = AppendText(FirmaFeldName, "Extra1", ",", False)
-                                        SortierFeldOneSortierFeldWert = AppendText(SortierFeldOneSortierFeldWert, "Extra1 = " + ExtText, ", ", False)
+                                        ValueToInsert = AppendText(ValueToInsert, ExtText, ",", False)
+                                        InsertField = AppendText(InsertField, "Extra1", ",", False)
+                                        UpdateField = AppendText(UpdateField, "Extra1 = " + ExtText, ", ", False)
                                     End If
                                 End If
 
                                 If Feld13 >= 0 Then
                                     If Not ReaderQuery.Item(Feld13).ToString() = "" Then
                                         Dim ExtText As String = "'" & SQLExpr(LeftStrg(Ext13 + ReaderQuery.Item(Feld13).ToString(), 50)) & "'"
-                                        FirmaFeldWert = AppendText(FirmaFeldWert, ExtText, ",", False)
-                                        FirmaFeldName = AppendText(FirmaFeldName, "Extra2", ",", False)
-                                        SortierFeldOneSortierFeldWert = AppendText(SortierFeldOneSortierFeldWert, "Extra2 = " + ExtText, ", ", False)
+                                        ValueToInsert = AppendText(ValueToInsert, ExtText, ",", False)
+                                        InsertField = AppendText(InsertField, "Extra2", ",", False)
+                                        UpdateField = AppendText(UpdateField, "Extra2 = " + ExtText, ", ", False)
                                     End If
                                 End If
 
                                 If IDFeldNumber >= 0 Then
                                     If Not ReaderQuery.Item(IDFeldNumber).ToString() = "" Then
                                         ' A non-numeric or empty ID leaves
-                                        ' SortierFeldTwoSortierFeldWert empty, and that sends the
+                                        ' UpdateString empty, and that sends the
                                         ' row to the insert branch below even when Deleted is off.
                                         If IsNumeric(ReaderQuery.Item(IDFeldNumber).ToString()) Then
-                                            FirmaFeldWert = AppendText(FirmaFeldWert, ReaderQuery.Item(IDFeldNumber).ToString(), ",", False)
-                                            FirmaFeldName = AppendText(FirmaFeldName, "IDNumber", ",", False)
+                                            ValueToInsert = AppendText(ValueToInsert, ReaderQuery.Item(IDFeldNumber).ToString(), ",", False)
+                                            InsertField = AppendText(InsertField, "IDNumber", ",", False)
                                             ' The existing-row lookup matches on both IDNumber and
                                             ' FromDatabase. The same ID coming from two different
                                             ' source databases therefore stays as two separate
                                             ' target rows. The ID is placed unquoted, which is why
                                             ' only numeric IDs get here.
-                                            SortierFeldTwoSortierFeldWert = "Select * from [" + Tabellenname + "] where ([IDNumber] IN (" + ReaderQuery.Item(IDFeldNumber).ToString() + ") AND [FromDatabase] IN (" + DataBaseNumber.ToString() + "))"
+                                            UpdateString = "Select * from [" + Tabellenname + "] where ([IDNumber] IN (" + ReaderQuery.Item(IDFeldNumber).ToString() + ") AND [FromDatabase] IN (" + DataBaseNumber.ToString() + "))"
 
                                         End If
                                     End If
@@ -370,7 +370,7 @@ Partial Public Class FrmMain
                                 ' When building one row fails, the error is logged and the loop
                                 ' goes on with the next row. The row is not written: its ID comes
                                 ' last, so it was not read.
-                                SortierFeldOneSortierFeldWert = ""
+                                UpdateField = ""
                                 Dim st As New StackTrace(ex, True)
                                 ' Get the top stack frame
                                 Dim sf As StackFrame = st.GetFrame(st.FrameCount - 1)
@@ -391,20 +391,20 @@ Partial Public Class FrmMain
                             End Try
 
                             ' A row is only written when at least one mapped field had a value. A
-                            ' row that has only an ID leaves SortierFeldOneSortierFeldWert empty
+                            ' row that has only an ID leaves UpdateField empty
                             ' and is skipped, because an UPDATE would have no SET list.
-                            If (Not FirmaFeldWert = "") And (Not SortierFeldOneSortierFeldWert = "") Then
+                            If (Not ValueToInsert = "") And (Not UpdateField = "") Then
 
                                 ' FromDatabase is appended to both the name list and the value
                                 ' list at the same point. This keeps the column list and the
                                 ' VALUES list the same length and in the same order.
-                                FirmaFeldWert = AppendText(FirmaFeldWert, CStr(DataBaseNumber), ",", False)
-                                FirmaFeldName = AppendText(FirmaFeldName, "FromDatabase", ",", False)
+                                ValueToInsert = AppendText(ValueToInsert, CStr(DataBaseNumber), ",", False)
+                                InsertField = AppendText(InsertField, "FromDatabase", ",", False)
                                 ' Insert without a lookup when Deleted is set or when the row has
                                 ' no usable ID. Otherwise the lookup decides between INSERT and
                                 ' UPDATE.
-                                If Deleted = True Or SortierFeldTwoSortierFeldWert = "" Then
-                                    Dim insertText As String = "INSERT INTO [" + Tabellenname + "] " + "(" + FirmaFeldName + ")" + " VALUES " + "(" + FirmaFeldWert + ")" + ";"
+                                If Deleted = True Or UpdateString = "" Then
+                                    Dim insertText As String = "INSERT INTO [" + Tabellenname + "] " + "(" + InsertField + ")" + " VALUES " + "(" + ValueToInsert + ")" + ";"
                                     ' One command object is reused for every INSERT and UPDATE.
                                     ' Only its connection and its text change per record.
                                     CmdInsert.Connection = connection2
@@ -417,8 +417,8 @@ Partial Public Class FrmMain
                                         End If
                                     End If
                                 Else
-                                    If DbRowExist(SortierFeldTwoSortierFeldWert, connection2) = False Then
-                                        Dim insertText As String = "INSERT INTO [" + Tabellenname + "] " + "(" + FirmaFeldName + ")" + " VALUES " + "(" + FirmaFeldWert + ")" + ";"
+                                    If DbRowExist(UpdateString, connection2) = False Then
+                                        Dim insertText As String = "INSERT INTO [" + Tabellenname + "] " + "(" + InsertField + ")" + " VALUES " + "(" + ValueToInsert + ")" + ";"
                                         CmdInsert.Connection = connection2
                                         If ExeCuteQuery(insertText, CmdInsert) Then
                                             CountInsertDatensatz = CountInsertDatensatz + 1
@@ -432,7 +432,7 @@ Partial Public Class FrmMain
                                         ' The UPDATE sets only the mapped data fields. IDNumber
                                         ' and FromDatabase are the match key and are not
                                         ' rewritten.
-                                        Dim insertText As String = "UPDATE [" + Tabellenname + "] SET " + SortierFeldOneSortierFeldWert + " WHERE ([IDNumber] IN (" + ReaderQuery.Item(IDFeldNumber).ToString() + ") AND [FromDatabase] IN (" + DataBaseNumber.ToString() + "));"
+                                        Dim insertText As String = "UPDATE [" + Tabellenname + "] SET " + UpdateField + " WHERE ([IDNumber] IN (" + ReaderQuery.Item(IDFeldNumber).ToString() + ") AND [FromDatabase] IN (" + DataBaseNumber.ToString() + "));"
                                         CmdInsert.Connection = connection2
                                         If ExeCuteQuery(insertText, CmdInsert) Then
                                             CountUpdateDatensatz = CountUpdateDatensatz + 1

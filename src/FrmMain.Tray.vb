@@ -77,8 +77,8 @@ Partial Public Class FrmMain
         Dim sZielDB As String = CreateSyncConnectionStrg()
 
         If TestConnection(sZielDB) Then
-            Dim tmpConna As New OleDbConnection(sZielDB)
-            tmpConna.Open()
+            Dim ZielConnection As New OleDbConnection(sZielDB)
+            ZielConnection.Open()
 
             ' The loop stops at the first DatabaseN section without a Titel. Sections must
             ' therefore be numbered without gaps, starting at 1.
@@ -104,7 +104,7 @@ Partial Public Class FrmMain
                                 sqlStmt = "ALTER TABLE [" & TabName.Replace("]", "]]") & "] ADD [Extra1] [varchar] (50) NULL;"
                                 sqlStmt2 = "ALTER TABLE [" & TabName.Replace("]", "]]") & "] ADD [Extra2] [varchar] (50) NULL;"
                         End Select
-                        cmd.Connection = tmpConna
+                        cmd.Connection = ZielConnection
                         ExeCuteQuery(sqlStmt, cmd)
                         ExeCuteQuery(sqlStmt2, cmd)
 
@@ -112,7 +112,7 @@ Partial Public Class FrmMain
                 End If
                 i += 1      'setzt den zähler hoch.
             End While
-            tmpConna.Close()
+            ZielConnection.Close()
         End If
     End Sub
 
@@ -121,7 +121,7 @@ Partial Public Class FrmMain
         NewItem()
     End Sub
 
-    Private Sub NotifyIcon2_MouseDoubleClick(sender As Object, e As MouseEventArgs) Handles NotifyIcon1.MouseDoubleClick
+    Private Sub NotifyIcon1_MouseDoubleClick(sender As Object, e As MouseEventArgs) Handles NotifyIcon1.MouseDoubleClick
         Try
             ' Restores the window as Öffnen does, and hides the tray icon until the next minimize.
             ToolStripMenuItem3_Click(sender, e)
