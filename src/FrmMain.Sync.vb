@@ -63,7 +63,7 @@ Partial Public Class FrmMain
 
         ' Val of an empty or missing entry gives 0, so an unset ServerType selects the SQL Server
         ' connection.
-        Dim StrServerType As Integer = (Val(Get_InI("Database" & DataBaseNumber, "ServerType", "")))
+        Dim StrServerType As Integer = Val(Get_InI("Database" & DataBaseNumber, "ServerType", ""))
         Dim Tabelle As String = Get_InI("Database" & DataBaseNumber, "TabellenName", "")
 
         ' Direkt defaults to "1", so a missing entry counts as set.
@@ -75,19 +75,19 @@ Partial Public Class FrmMain
         ' Field numbers in the INI are 1-based and 0 means "not mapped". Subtracting 1 turns them
         ' into reader column indexes, and an unmapped field becomes -1, which the row loop skips.
         ' For example, Feld3=4 reads column index 3, and Feld3=0 gives -1.
-        Feld1 = ((Val(Get_InI("Database" & DataBaseNumber, "Feld1", "0"))) - 1)
-        Feld2 = ((Val(Get_InI("Database" & DataBaseNumber, "Feld2", "0"))) - 1)
-        Feld3 = ((Val(Get_InI("Database" & DataBaseNumber, "Feld3", "0"))) - 1)
-        Feld4 = ((Val(Get_InI("Database" & DataBaseNumber, "Feld4", "0"))) - 1)
-        Feld5 = ((Val(Get_InI("Database" & DataBaseNumber, "Feld5", "0"))) - 1)
-        Feld6 = ((Val(Get_InI("Database" & DataBaseNumber, "Feld6", "0"))) - 1)
-        Feld7 = ((Val(Get_InI("Database" & DataBaseNumber, "Feld7", "0"))) - 1)
-        Feld8 = ((Val(Get_InI("Database" & DataBaseNumber, "Feld8", "0"))) - 1)
-        Feld9 = ((Val(Get_InI("Database" & DataBaseNumber, "Feld9", "0"))) - 1)
-        Feld10 = ((Val(Get_InI("Database" & DataBaseNumber, "Feld10", "0"))) - 1)
-        Feld11 = ((Val(Get_InI("Database" & DataBaseNumber, "Feld11", "0"))) - 1)
-        Feld12 = ((Val(Get_InI("Database" & DataBaseNumber, "Feld12", "0"))) - 1)
-        Feld13 = ((Val(Get_InI("Database" & DataBaseNumber, "Feld13", "0"))) - 1)
+        Feld1 = Val(Get_InI("Database" & DataBaseNumber, "Feld1", "0")) - 1
+        Feld2 = Val(Get_InI("Database" & DataBaseNumber, "Feld2", "0")) - 1
+        Feld3 = Val(Get_InI("Database" & DataBaseNumber, "Feld3", "0")) - 1
+        Feld4 = Val(Get_InI("Database" & DataBaseNumber, "Feld4", "0")) - 1
+        Feld5 = Val(Get_InI("Database" & DataBaseNumber, "Feld5", "0")) - 1
+        Feld6 = Val(Get_InI("Database" & DataBaseNumber, "Feld6", "0")) - 1
+        Feld7 = Val(Get_InI("Database" & DataBaseNumber, "Feld7", "0")) - 1
+        Feld8 = Val(Get_InI("Database" & DataBaseNumber, "Feld8", "0")) - 1
+        Feld9 = Val(Get_InI("Database" & DataBaseNumber, "Feld9", "0")) - 1
+        Feld10 = Val(Get_InI("Database" & DataBaseNumber, "Feld10", "0")) - 1
+        Feld11 = Val(Get_InI("Database" & DataBaseNumber, "Feld11", "0")) - 1
+        Feld12 = Val(Get_InI("Database" & DataBaseNumber, "Feld12", "0")) - 1
+        Feld13 = Val(Get_InI("Database" & DataBaseNumber, "Feld13", "0")) - 1
         ' If ZielTabelle is not configured, the target table name falls back to DalmetroKontakte.
         Tabellenname = Get_InI("Database" & DataBaseNumber, "ZielTabelle", "DalmetroKontakte")
 
@@ -113,7 +113,7 @@ Partial Public Class FrmMain
             Deleted = True ' Immer löschen wenn kein IDFeld ausgewählt wurde.
             IDFeldNumber = -1
         Else
-            IDFeldNumber = ((Val(Get_InI("Database" & DataBaseNumber, "IDFeld", "0"))) - 1)
+            IDFeldNumber = Val(Get_InI("Database" & DataBaseNumber, "IDFeld", "0")) - 1
         End If
 
 
@@ -381,7 +381,7 @@ Partial Public Class FrmMain
 
                                 If Display Then
                                     If IsExecutedInIDE() Then
-                                        MessageBox.Show("Fehler in " + ExtractFileName(filename) + vbCrLf + "Methode: " + method + vbCrLf + "Zeile " & CStr(line) & vbCrLf + "Meldung:" + ex.Message, PKtName, MessageBoxButtons.OK)
+                                        MessageBox.Show("Fehler in " + ExtractFileName(filename) + vbCrLf + "Methode: " + method + vbCrLf + "Zeile " & line & vbCrLf + "Meldung:" + ex.Message, PKtName, MessageBoxButtons.OK)
                                     Else
                                         WriteErrorLogFile(method, ExtractFileName(filename), line, ex.Message)
                                     End If
@@ -496,7 +496,7 @@ Partial Public Class FrmMain
 
                     If Display Then
                         If IsExecutedInIDE() Then
-                            MessageBox.Show("Fehler in " + ExtractFileName(filename) + vbCrLf + "Methode: " + method + vbCrLf + "Zeile " & CStr(line) & vbCrLf + "Meldung:" + ex.Message, PKtName, MessageBoxButtons.OK)
+                            MessageBox.Show("Fehler in " + ExtractFileName(filename) + vbCrLf + "Methode: " + method + vbCrLf + "Zeile " & line & vbCrLf + "Meldung:" + ex.Message, PKtName, MessageBoxButtons.OK)
                         Else
                             WriteErrorLogFile(method, ExtractFileName(filename), line, ex.Message)
                         End If

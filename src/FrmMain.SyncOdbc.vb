@@ -24,7 +24,6 @@ Partial Public Class FrmMain
         Dim NummerInsertedCounter As Long = 0
         Dim NummerReadCounter As Long = 0
 
-        Dim NewConnection As System.Data.Odbc.OdbcConnection
         Dim cmd As New System.Data.Odbc.OdbcCommand
 
         Dim oleCommand As New OleDbCommand
@@ -34,66 +33,64 @@ Partial Public Class FrmMain
         Dim SyncConnectionStrg As String
         Dim Odbc_Connection_String As String, InsertSQL As String, SQLStrg As String, SQLStrg2 As String, ValueStrg1 As String, FieldStrg1 As String, TmpStrg1 As String
         Dim ClearTable As Boolean = False
-        Dim DbServer As String = Get_InI("Database" & CStr(DataBaseNumber), "Server", "")
-        Dim DbPort As String = Get_InI("Database" & CStr(DataBaseNumber), "Port", "")
         Dim VIDNumber As Integer
-        Dim DbPasswort As String = Get_InI("Database" & CStr(DataBaseNumber), "Passwort", "")
-        Dim DbBenutzername As String = Get_InI("Database" & CStr(DataBaseNumber), "Benutzername", "")
-        Dim DbDatenbank As String = Get_InI("Database" & CStr(DataBaseNumber), "Datenbank", "")
-        Dim TabellenName As String = Get_InI("Database" & CStr(DataBaseNumber), "TabellenName", "")
+        Dim DbPasswort As String = Get_InI("Database" & DataBaseNumber, "Passwort", "")
+        Dim DbBenutzername As String = Get_InI("Database" & DataBaseNumber, "Benutzername", "")
+        Dim DbDatenbank As String = Get_InI("Database" & DataBaseNumber, "Datenbank", "")
+        Dim TabellenName As String = Get_InI("Database" & DataBaseNumber, "TabellenName", "")
         Dim FeldNummer1 As Integer
         ' Feld values in the ini are 1-based column positions, and subtracting 1 gives the reader
         ' ordinal. Feld3=4 reads column index 3; a missing, "0" or non-numeric value gives -1,
         ' which switches that field off.
-        FeldNummer1 = CInt(Val(Get_InI("Database" & CStr(DataBaseNumber), "Feld1", "0")) - 1)
+        FeldNummer1 = CInt(Val(Get_InI("Database" & DataBaseNumber, "Feld1", "0")) - 1)
         Dim FeldNummer2 As Integer
-        FeldNummer2 = CInt(Val(Get_InI("Database" & CStr(DataBaseNumber), "Feld2", "0")) - 1)
+        FeldNummer2 = CInt(Val(Get_InI("Database" & DataBaseNumber, "Feld2", "0")) - 1)
         Dim FeldNummer3 As Integer
-        FeldNummer3 = CInt(Val(Get_InI("Database" & CStr(DataBaseNumber), "Feld3", "0")) - 1)
+        FeldNummer3 = CInt(Val(Get_InI("Database" & DataBaseNumber, "Feld3", "0")) - 1)
         Dim FeldNummer4 As Integer
-        FeldNummer4 = CInt(Val(Get_InI("Database" & CStr(DataBaseNumber), "Feld4", "0")) - 1)
+        FeldNummer4 = CInt(Val(Get_InI("Database" & DataBaseNumber, "Feld4", "0")) - 1)
         Dim FeldNummer5 As Integer
-        FeldNummer5 = CInt(Val(Get_InI("Database" & CStr(DataBaseNumber), "Feld5", "0")) - 1)
+        FeldNummer5 = CInt(Val(Get_InI("Database" & DataBaseNumber, "Feld5", "0")) - 1)
         Dim FeldNummer6 As Integer
-        FeldNummer6 = CInt(Val(Get_InI("Database" & CStr(DataBaseNumber), "Feld6", "0")) - 1)
+        FeldNummer6 = CInt(Val(Get_InI("Database" & DataBaseNumber, "Feld6", "0")) - 1)
         Dim FeldNummer7 As Integer
-        FeldNummer7 = CInt(Val(Get_InI("Database" & CStr(DataBaseNumber), "Feld7", "0")) - 1)
+        FeldNummer7 = CInt(Val(Get_InI("Database" & DataBaseNumber, "Feld7", "0")) - 1)
         Dim FeldNummer8 As Integer
-        FeldNummer8 = CInt(Val(Get_InI("Database" & CStr(DataBaseNumber), "Feld8", "0")) - 1)
+        FeldNummer8 = CInt(Val(Get_InI("Database" & DataBaseNumber, "Feld8", "0")) - 1)
         Dim FeldNummer9 As Integer
-        FeldNummer9 = CInt(Val(Get_InI("Database" & CStr(DataBaseNumber), "Feld9", "0")) - 1)
+        FeldNummer9 = CInt(Val(Get_InI("Database" & DataBaseNumber, "Feld9", "0")) - 1)
         Dim FeldNummer10 As Integer
-        FeldNummer10 = CInt(Val(Get_InI("Database" & CStr(DataBaseNumber), "Feld10", "0")) - 1)
+        FeldNummer10 = CInt(Val(Get_InI("Database" & DataBaseNumber, "Feld10", "0")) - 1)
         Dim FeldNummer11 As Integer
-        FeldNummer11 = CInt(Val(Get_InI("Database" & CStr(DataBaseNumber), "Feld11", "0")) - 1)
+        FeldNummer11 = CInt(Val(Get_InI("Database" & DataBaseNumber, "Feld11", "0")) - 1)
         Dim FeldNummer12 As Integer
-        FeldNummer12 = CInt(Val(Get_InI("Database" & CStr(DataBaseNumber), "Feld12", "0")) - 1)
+        FeldNummer12 = CInt(Val(Get_InI("Database" & DataBaseNumber, "Feld12", "0")) - 1)
         Dim FeldNummer13 As Integer
-        FeldNummer13 = CInt(Val(Get_InI("Database" & CStr(DataBaseNumber), "Feld13", "0")) - 1)
+        FeldNummer13 = CInt(Val(Get_InI("Database" & DataBaseNumber, "Feld13", "0")) - 1)
         Dim KontaktName As String
         ' The target table is created here, before the connection tests, so it exists even if the
         ' sync itself is skipped.
-        KontaktName = Get_InI("Database" & CStr(DataBaseNumber), "ZielTabelle", "DalmetroKontakte")
+        KontaktName = Get_InI("Database" & DataBaseNumber, "ZielTabelle", "DalmetroKontakte")
         WriteLogFile("ZielTabelle: " & KontaktName)
         SyncConnectionStrg = CreateSyncConnectionStrg()
         If DbTableExists(KontaktName, SyncConnectionStrg) = False Then
             CreateNewDalmetroDataTable(KontaktName, SyncConnectionStrg)
         End If
         Dim TableOwner As String
-        TableOwner = Get_InI("Database" & CStr(DataBaseNumber), "TabellenUsername", "")
+        TableOwner = Get_InI("Database" & DataBaseNumber, "TabellenUsername", "")
 
         ' ClearTable removes this database's target rows before the read, so every row goes down
         ' the insert branch.
-        If Get_InI("Database" & CStr(DataBaseNumber), "DeleteBevor", "0") = "1" Then
+        If Get_InI("Database" & DataBaseNumber, "DeleteBevor", "0") = "1" Then
             ClearTable = True
         End If
         ' Without an ID column, rows cannot be matched to existing ones. This database's rows are
         ' removed, every row is inserted again and the delete pass below is skipped.
-        If Val(Get_InI("Database" & CStr(DataBaseNumber), "IDFeld", "0")) <= 0 Then 'keine ID Map ist vorhanden 
+        If Val(Get_InI("Database" & DataBaseNumber, "IDFeld", "0")) <= 0 Then 'keine ID Map ist vorhanden 
             ClearTable = True
             VIDNumber = -1
         Else
-            VIDNumber = CInt(Val(Get_InI("Database" & CStr(DataBaseNumber), "IDFeld", "0")) - 1)
+            VIDNumber = CInt(Val(Get_InI("Database" & DataBaseNumber, "IDFeld", "0")) - 1)
         End If
 
         If ClearTable Then
@@ -105,9 +102,9 @@ Partial Public Class FrmMain
         Dim UseSort As Boolean = False
         Dim SortFieldName As String = ""
         ' "Bitte wählen" is the unselected placeholder and counts as no sort field.
-        If Get_InI("Database" & CStr(DataBaseNumber), "SortierFeldName", "") <> "" And Get_InI("Database" & CStr(DataBaseNumber), "SortierFeldName", "") <> "Bitte wählen" Then
+        If Get_InI("Database" & DataBaseNumber, "SortierFeldName", "") <> "" And Get_InI("Database" & DataBaseNumber, "SortierFeldName", "") <> "Bitte wählen" Then
             UseSort = True
-            SortFieldName = Get_InI("Database" & CStr(DataBaseNumber), "SortierFeldName", "")
+            SortFieldName = Get_InI("Database" & DataBaseNumber, "SortierFeldName", "")
         End If
 
         GetExtension(DataBaseNumber)
@@ -123,18 +120,17 @@ Partial Public Class FrmMain
 
         Odbc_Connection_String = CreateConnenctionODBC(DbDatenbank, DbBenutzername, DbPasswort)
         RtrnValue = False
-        Dim CS1 As Boolean
-        CS1 = TestConnectionODBC(Odbc_Connection_String)
+        Dim SourceConnectionIsOk As Boolean
+        SourceConnectionIsOk = TestConnectionODBC(Odbc_Connection_String)
         Dim ConDalmetroKontakte As Boolean = TestConnection(SyncConnectionStrg)
         ' If either test fails, nothing is read or written, and the method returns False after
         ' resetting the progress bar.
-        If CS1 And ConDalmetroKontakte Then
+        If SourceConnectionIsOk And ConDalmetroKontakte Then
             Dim My_Connection As System.Data.Odbc.OdbcConnection
             Dim SyncConnection As OleDbConnection
-            NewConnection = New System.Data.Odbc.OdbcConnection(Odbc_Connection_String)
+            My_Connection = New System.Data.Odbc.OdbcConnection(Odbc_Connection_String)
 
             SyncConnection = New OleDbConnection(SyncConnectionStrg)
-            My_Connection = NewConnection
             cmd.Connection = My_Connection
             If UseSort Then
                 If TableOwner <> "" Then
@@ -182,7 +178,7 @@ Partial Public Class FrmMain
                     ' totalrows is only written to the log here; the loop does not use it as a
                     ' bound.
                     Dim totalrows As Integer = Convert.ToInt32(command.ExecuteScalar())
-                    WriteLogFile("Datensätze gefunden: " & CStr(totalrows))
+                    WriteLogFile("Datensätze gefunden: " & totalrows)
 
                     If ClearTable Then ' Alle Einträge die aus dieser Datenbank stammen löschen
                         Dim CmdDelete As New OleDbCommand("", SyncConnection)
@@ -218,97 +214,97 @@ Partial Public Class FrmMain
                                 ' existing local value of that column is therefore kept rather
                                 ' than cleared.
                                 If FeldNummer1 >= 0 Then
-                                    If CStr(odbcDR.Item(FeldNummer1).ToString) <> "" Then
-                                        TmpStrg1 = LeftStrg(Ext1 & CStr(odbcDR.Item(FeldNummer1).ToString), 50)
+                                    If odbcDR.Item(FeldNummer1).ToString <> "" Then
+                                        TmpStrg1 = LeftStrg(Ext1 & odbcDR.Item(FeldNummer1).ToString, 50)
                                         ValueStrg1 = If(ValueStrg1 = "", "?", ValueStrg1 & ",?")
                                         FeldWerte.Add(TmpStrg1)
-                                        FieldStrg1 = AppendText(FieldStrg1, CStr("Firma"), ",", False)
+                                        FieldStrg1 = AppendText(FieldStrg1, "Firma", ",", False)
                                         SQLStrg2 = AppendText(SQLStrg2, "Firma = ?", ", ", False)
                                     End If
                                 End If
                                 If FeldNummer2 >= 0 Then
-                                    If CStr(odbcDR.Item(FeldNummer2).ToString) <> "" Then
-                                        TmpStrg1 = LeftStrg(Ext2 & CStr(odbcDR.Item(FeldNummer2).ToString), 50)
+                                    If odbcDR.Item(FeldNummer2).ToString <> "" Then
+                                        TmpStrg1 = LeftStrg(Ext2 & odbcDR.Item(FeldNummer2).ToString, 50)
                                         ValueStrg1 = If(ValueStrg1 = "", "?", ValueStrg1 & ",?")
                                         FeldWerte.Add(TmpStrg1)
-                                        FieldStrg1 = AppendText(FieldStrg1, CStr("Name"), ",", False)
+                                        FieldStrg1 = AppendText(FieldStrg1, "Name", ",", False)
                                         SQLStrg2 = AppendText(SQLStrg2, "Name = ?", ", ", False)
                                     End If
                                 End If
                                 If FeldNummer3 >= 0 Then
-                                    If CStr(odbcDR.Item(FeldNummer3).ToString) <> "" Then
-                                        TmpStrg1 = LeftStrg(Ext3 & CStr(odbcDR.Item(FeldNummer3).ToString), 50)
+                                    If odbcDR.Item(FeldNummer3).ToString <> "" Then
+                                        TmpStrg1 = LeftStrg(Ext3 & odbcDR.Item(FeldNummer3).ToString, 50)
                                         ValueStrg1 = If(ValueStrg1 = "", "?", ValueStrg1 & ",?")
                                         FeldWerte.Add(TmpStrg1)
-                                        FieldStrg1 = AppendText(FieldStrg1, CStr("Vorname"), ",", False)
+                                        FieldStrg1 = AppendText(FieldStrg1, "Vorname", ",", False)
                                         SQLStrg2 = AppendText(SQLStrg2, "Vorname = ?", ", ", False)
                                     End If
                                 End If
                                 If FeldNummer4 >= 0 Then
-                                    If CStr(odbcDR.Item(FeldNummer4).ToString) <> "" Then
+                                    If odbcDR.Item(FeldNummer4).ToString <> "" Then
                                         ' Fields 4 to 7 are phone numbers and pass through
                                         ' Get_Telefonnumber before LeftStrg; the other fields are
                                         ' stored as read.
-                                        TmpStrg1 = LeftStrg(Ext4 & Get_Telefonnumber(CStr(odbcDR.Item(FeldNummer4).ToString), SVorwahlenExist, TelefonnummernFormat, False), 50)
+                                        TmpStrg1 = LeftStrg(Ext4 & Get_Telefonnumber(odbcDR.Item(FeldNummer4).ToString, SVorwahlenExist, TelefonnummernFormat, False), 50)
                                         ValueStrg1 = If(ValueStrg1 = "", "?", ValueStrg1 & ",?")
                                         FeldWerte.Add(TmpStrg1)
-                                        FieldStrg1 = AppendText(FieldStrg1, CStr("Telefon_Privat"), ",", False)
+                                        FieldStrg1 = AppendText(FieldStrg1, "Telefon_Privat", ",", False)
                                         SQLStrg2 = AppendText(SQLStrg2, "Telefon_Privat = ?", ", ", False)
                                     End If
                                 End If
                                 If FeldNummer5 >= 0 Then
-                                    If CStr(odbcDR.Item(FeldNummer5).ToString) <> "" Then
-                                        TmpStrg1 = LeftStrg(Ext5 & Get_Telefonnumber(CStr(odbcDR.Item(FeldNummer5).ToString), SVorwahlenExist, TelefonnummernFormat, False), 50)
+                                    If odbcDR.Item(FeldNummer5).ToString <> "" Then
+                                        TmpStrg1 = LeftStrg(Ext5 & Get_Telefonnumber(odbcDR.Item(FeldNummer5).ToString, SVorwahlenExist, TelefonnummernFormat, False), 50)
                                         ValueStrg1 = If(ValueStrg1 = "", "?", ValueStrg1 & ",?")
                                         FeldWerte.Add(TmpStrg1)
-                                        FieldStrg1 = AppendText(FieldStrg1, CStr("Telefon_Geschaeft"), ",", False)
+                                        FieldStrg1 = AppendText(FieldStrg1, "Telefon_Geschaeft", ",", False)
                                         SQLStrg2 = AppendText(SQLStrg2, "Telefon_Geschaeft = ?", ", ", False)
                                     End If
                                 End If
 
                                 If FeldNummer6 >= 0 Then
-                                    If CStr(odbcDR.Item(FeldNummer6).ToString) <> "" Then
-                                        TmpStrg1 = LeftStrg(Ext6 & Get_Telefonnumber(CStr(odbcDR.Item(FeldNummer6).ToString), SVorwahlenExist, TelefonnummernFormat, False), 50)
+                                    If odbcDR.Item(FeldNummer6).ToString <> "" Then
+                                        TmpStrg1 = LeftStrg(Ext6 & Get_Telefonnumber(odbcDR.Item(FeldNummer6).ToString, SVorwahlenExist, TelefonnummernFormat, False), 50)
                                         ValueStrg1 = If(ValueStrg1 = "", "?", ValueStrg1 & ",?")
                                         FeldWerte.Add(TmpStrg1)
 
-                                        FieldStrg1 = AppendText(FieldStrg1, CStr("Mobiltelefon1"), ",", False)
+                                        FieldStrg1 = AppendText(FieldStrg1, "Mobiltelefon1", ",", False)
                                         SQLStrg2 = AppendText(SQLStrg2, "Mobiltelefon1 = ?", ", ", False)
                                     End If
                                 End If
                                 If FeldNummer7 >= 0 Then
-                                    If CStr(odbcDR.Item(FeldNummer7).ToString) <> "" Then
-                                        TmpStrg1 = LeftStrg(Ext7 & Get_Telefonnumber(CStr(odbcDR.Item(FeldNummer7).ToString), SVorwahlenExist, TelefonnummernFormat, False), 50)
+                                    If odbcDR.Item(FeldNummer7).ToString <> "" Then
+                                        TmpStrg1 = LeftStrg(Ext7 & Get_Telefonnumber(odbcDR.Item(FeldNummer7).ToString, SVorwahlenExist, TelefonnummernFormat, False), 50)
                                         ValueStrg1 = If(ValueStrg1 = "", "?", ValueStrg1 & ",?")
                                         FeldWerte.Add(TmpStrg1)
-                                        FieldStrg1 = AppendText(FieldStrg1, CStr("Mobiltelefon2"), ",", False)
+                                        FieldStrg1 = AppendText(FieldStrg1, "Mobiltelefon2", ",", False)
                                         SQLStrg2 = AppendText(SQLStrg2, "Mobiltelefon2 = ?", ", ", False)
                                     End If
                                 End If
                                 If FeldNummer8 >= 0 Then
-                                    If CStr(odbcDR.Item(FeldNummer8).ToString) <> "" Then
-                                        TmpStrg1 = LeftStrg(Ext8 & CStr(odbcDR.Item(FeldNummer8).ToString), 50)
+                                    If odbcDR.Item(FeldNummer8).ToString <> "" Then
+                                        TmpStrg1 = LeftStrg(Ext8 & odbcDR.Item(FeldNummer8).ToString, 50)
                                         ValueStrg1 = If(ValueStrg1 = "", "?", ValueStrg1 & ",?")
                                         FeldWerte.Add(TmpStrg1)
-                                        FieldStrg1 = AppendText(FieldStrg1, CStr("Strasse"), ",", False)
+                                        FieldStrg1 = AppendText(FieldStrg1, "Strasse", ",", False)
                                         SQLStrg2 = AppendText(SQLStrg2, "Strasse = ?", ", ", False)
                                     End If
                                 End If
                                 If FeldNummer9 >= 0 Then
-                                    If CStr(odbcDR.Item(FeldNummer9).ToString) <> "" Then
-                                        TmpStrg1 = LeftStrg(Ext9 & CStr(odbcDR.Item(FeldNummer9).ToString), 50)
+                                    If odbcDR.Item(FeldNummer9).ToString <> "" Then
+                                        TmpStrg1 = LeftStrg(Ext9 & odbcDR.Item(FeldNummer9).ToString, 50)
                                         ValueStrg1 = If(ValueStrg1 = "", "?", ValueStrg1 & ",?")
                                         FeldWerte.Add(TmpStrg1)
-                                        FieldStrg1 = AppendText(FieldStrg1, CStr("PLZ"), ",", False)
+                                        FieldStrg1 = AppendText(FieldStrg1, "PLZ", ",", False)
                                         SQLStrg2 = AppendText(SQLStrg2, "PLZ = ?", ", ", False)
                                     End If
                                 End If
                                 If FeldNummer10 >= 0 Then
-                                    If CStr(odbcDR.Item(FeldNummer10).ToString) <> "" Then
-                                        TmpStrg1 = LeftStrg(Ext10 & CStr(odbcDR.Item(FeldNummer10).ToString), 50)
+                                    If odbcDR.Item(FeldNummer10).ToString <> "" Then
+                                        TmpStrg1 = LeftStrg(Ext10 & odbcDR.Item(FeldNummer10).ToString, 50)
                                         ValueStrg1 = If(ValueStrg1 = "", "?", ValueStrg1 & ",?")
                                         FeldWerte.Add(TmpStrg1)
-                                        FieldStrg1 = AppendText(FieldStrg1, CStr("Ort"), ",", False)
+                                        FieldStrg1 = AppendText(FieldStrg1, "Ort", ",", False)
                                         SQLStrg2 = AppendText(SQLStrg2, "Ort = ?", ", ", False)
                                     End If
                                 End If
@@ -316,30 +312,30 @@ Partial Public Class FrmMain
                                 If FeldNummer11 >= 0 Then
                                     ' ValidateEmail only decides whether the field is taken; the
                                     ' raw source value is what gets stored.
-                                    If ValidateEmail(CStr(odbcDR.Item(FeldNummer11).ToString)) <> "" Then
-                                        TmpStrg1 = LeftStrg(Ext11 & CStr(odbcDR.Item(FeldNummer11).ToString), 50)
+                                    If ValidateEmail(odbcDR.Item(FeldNummer11).ToString) <> "" Then
+                                        TmpStrg1 = LeftStrg(Ext11 & odbcDR.Item(FeldNummer11).ToString, 50)
                                         ValueStrg1 = If(ValueStrg1 = "", "?", ValueStrg1 & ",?")
                                         FeldWerte.Add(TmpStrg1)
-                                        FieldStrg1 = AppendText(FieldStrg1, CStr("Email"), ",", False)
+                                        FieldStrg1 = AppendText(FieldStrg1, "Email", ",", False)
                                         SQLStrg2 = AppendText(SQLStrg2, "EMail = ?", ", ", False)
                                     End If
                                 End If
 
                                 If FeldNummer12 >= 0 Then
-                                    If CStr(odbcDR.Item(FeldNummer12).ToString) <> "" Then
-                                        TmpStrg1 = LeftStrg(Ext12 & CStr(odbcDR.Item(FeldNummer12).ToString), 50)
+                                    If odbcDR.Item(FeldNummer12).ToString <> "" Then
+                                        TmpStrg1 = LeftStrg(Ext12 & odbcDR.Item(FeldNummer12).ToString, 50)
                                         ValueStrg1 = If(ValueStrg1 = "", "?", ValueStrg1 & ",?")
                                         FeldWerte.Add(TmpStrg1)
-                                        FieldStrg1 = AppendText(FieldStrg1, CStr("Extra1"), ",", False)
+                                        FieldStrg1 = AppendText(FieldStrg1, "Extra1", ",", False)
                                         SQLStrg2 = AppendText(SQLStrg2, "Extra1 = ?", ", ", False)
                                     End If
                                 End If
                                 If FeldNummer13 >= 0 Then
-                                    If CStr(odbcDR.Item(FeldNummer13).ToString) <> "" Then
-                                        TmpStrg1 = LeftStrg(Ext13 & CStr(odbcDR.Item(FeldNummer13).ToString), 50)
+                                    If odbcDR.Item(FeldNummer13).ToString <> "" Then
+                                        TmpStrg1 = LeftStrg(Ext13 & odbcDR.Item(FeldNummer13).ToString, 50)
                                         ValueStrg1 = If(ValueStrg1 = "", "?", ValueStrg1 & ",?")
                                         FeldWerte.Add(TmpStrg1)
-                                        FieldStrg1 = AppendText(FieldStrg1, CStr("Extra2"), ",", False)
+                                        FieldStrg1 = AppendText(FieldStrg1, "Extra2", ",", False)
                                         SQLStrg2 = AppendText(SQLStrg2, "Extra2 = ?", ", ", False)
                                     End If
                                 End If
@@ -349,15 +345,15 @@ Partial Public Class FrmMain
                                 ' non-numeric ID leaves SQLStrg empty, which makes the row an
                                 ' insert.
                                 If VIDNumber >= 0 Then
-                                    If CStr(odbcDR.Item(VIDNumber).ToString) <> "" Then
+                                    If odbcDR.Item(VIDNumber).ToString <> "" Then
                                         If IsNumeric(odbcDR.Item(VIDNumber).ToString) Then
                                             ValueStrg1 = AppendText(ValueStrg1, odbcDR.Item(VIDNumber).ToString, ",", False)
-                                            FieldStrg1 = AppendText(FieldStrg1, CStr("IDNumber"), ",", False)
+                                            FieldStrg1 = AppendText(FieldStrg1, "IDNumber", ",", False)
 
                                             ' A local row is identified by IDNumber together with
                                             ' FromDatabase, so equal IDs from different configured
                                             ' databases do not match each other.
-                                            SQLStrg = "Select * from [" & KontaktName & "] where ([IDNumber] IN (" & odbcDR.Item(VIDNumber).ToString & ") AND [FromDatabase] IN (" & CStr(DataBaseNumber) & "))"
+                                            SQLStrg = "Select * from [" & KontaktName & "] where ([IDNumber] IN (" & odbcDR.Item(VIDNumber).ToString & ") AND [FromDatabase] IN (" & DataBaseNumber & "))"
                                         End If
                                     End If
                                 End If
@@ -380,7 +376,7 @@ Partial Public Class FrmMain
                                     If IsExecutedInIDE() Then
                                         MessageBox.Show("Fehler in " & ExtractFileName(fileName) & vbCrLf &
                             "Methode: " & methodName & vbCrLf &
-                            "Zeile " & CStr(lineNumber) & vbCrLf &
+                            "Zeile " & lineNumber & vbCrLf &
                             "Meldung:" & ex.Message, PKtName, MessageBoxButtons.OK)
                                     Else
                                         WriteErrorLogFile(methodName, ExtractFileName(fileName), CStr(lineNumber), ex.Message)
@@ -398,7 +394,7 @@ Partial Public Class FrmMain
                             ' to SQLStrg2.
                             If ValueStrg1 <> "" And SQLStrg2 <> "" Then
                                 ValueStrg1 = AppendText(ValueStrg1, CStr(DataBaseNumber), ",", False)
-                                FieldStrg1 = AppendText(FieldStrg1, CStr("FromDatabase"), ",", False)
+                                FieldStrg1 = AppendText(FieldStrg1, "FromDatabase", ",", False)
                                 ' oleCommand is reused for every row, so its parameters are
                                 ' rebuilt from FeldWerte each time.
                                 oleCommand.Parameters.Clear()
@@ -443,7 +439,7 @@ Partial Public Class FrmMain
                                     Else            'Update
                                         ' Only the columns in SQLStrg2 are changed; FromDatabase
                                         ' and IDNumber stay as they are.
-                                        InsertSQL = "UPDATE [" & KontaktName & "] SET " & SQLStrg2 & " WHERE ([IDNumber] IN (" & odbcDR.Item(VIDNumber).ToString & ") AND [FromDatabase] IN (" & CStr(DataBaseNumber) & "));"
+                                        InsertSQL = "UPDATE [" & KontaktName & "] SET " & SQLStrg2 & " WHERE ([IDNumber] IN (" & odbcDR.Item(VIDNumber).ToString & ") AND [FromDatabase] IN (" & DataBaseNumber & "));"
                                         WriteLogFile("Update-SQL: " & InsertSQL)
                                         oleCommand.Connection = SyncConnection
 
@@ -483,9 +479,9 @@ Partial Public Class FrmMain
                     odbcDR.Close()
 
                     Dim IDNrFldName As String
-                    IDNrFldName = Get_InI("Database" & CStr(DataBaseNumber), "IDFeldName", "")
+                    IDNrFldName = Get_InI("Database" & DataBaseNumber, "IDFeldName", "")
                     Dim UseDelete As String
-                    UseDelete = Get_InI("Database" & CStr(DataBaseNumber), "UseDelete", "0")
+                    UseDelete = Get_InI("Database" & DataBaseNumber, "UseDelete", "0")
                     ' Deletion needs all three: an ID column position for matching, IDFeldName for
                     ' the source lookup, and UseDelete=1.
                     If VIDNumber >= 0 And IDNrFldName <> "" And UseDelete = "1" Then
@@ -570,7 +566,7 @@ Partial Public Class FrmMain
                         If IsExecutedInIDE() Then
                             MessageBox.Show("Fehler in " & ExtractFileName(fileName) & vbCrLf &
                         "Methode: " & methodName & vbCrLf &
-                        "Zeile " & CStr(lineNumber) & vbCrLf &
+                        "Zeile " & lineNumber & vbCrLf &
                         "Meldung:" & ex.Message, PKtName, MessageBoxButtons.OK)
                         Else
                             WriteErrorLogFile(methodName, ExtractFileName(fileName), CStr(lineNumber), ex.Message)

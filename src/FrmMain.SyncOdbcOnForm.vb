@@ -24,8 +24,6 @@ Partial Public Class FrmMain
         Dim UpdateString As String
         Dim InsertValue As String
         Dim FieldDelete As Boolean = False
-        Get_InI("Database" & DataBaseNumber, "Server", "")
-        Get_InI("Database" & DataBaseNumber, "Port", "")
         Dim IDField As Integer
         Dim Passwort As String = Get_InI("Database" & DataBaseNumber, "Passwort", "")
         Dim Benutzername As String = Get_InI("Database" & DataBaseNumber, "Benutzername", "")
@@ -94,14 +92,14 @@ Partial Public Class FrmMain
             gcmd.Connection = ODbcConnection
 
             If Selection Then
-                If UserName <> ("") Then
+                If UserName <> "" Then
                     gcmd.CommandText = "SELECT * FROM " & UserName + "." + Table & " ORDER BY " & Table & "." & Order & " ASC"
                     Label35.Text = ""
                 Else
                     gcmd.CommandText = "SELECT * FROM " & Table & " ORDER BY " & Order
                 End If
             Else
-                If UserName <> ("") Then
+                If UserName <> "" Then
                     gcmd.CommandText = "SELECT * FROM " & UserName + "." + Table
                 Else
                     gcmd.CommandText = "SELECT * FROM " & Table
@@ -119,7 +117,7 @@ Partial Public Class FrmMain
                             If DataBaseNumber <= 0 Then
                                 InsertString = "Delete From [" & Destination & "];"
                             Else
-                                InsertString = "Delete From [" & Destination & "] where ([FromDatabase] IN (" & CStr(DataBaseNumber) & "));"
+                                InsertString = "Delete From [" & Destination & "] where ([FromDatabase] IN (" & DataBaseNumber & "));"
                             End If
                             DbCommand.Connection = dbConnect
                             FieldDelete = ExeCuteQuery(InsertString, DbCommand)
@@ -151,7 +149,7 @@ Partial Public Class FrmMain
                             InsertField = ""     'Die bennenung der Felder
                             Try
                                 If Field1 >= 0 Then
-                                    If Not grea.Item(Field1).ToString = ("") Then
+                                    If Not grea.Item(Field1).ToString = "" Then
                                         InsertValue = "'" & SQLExpr(LeftStrg(Ext1 & grea.Item(Field1).ToString, 50)) & "'"
 
                                         ValueToInsert = AppendText(ValueToInsert, InsertValue, ",", False)
@@ -160,7 +158,7 @@ Partial Public Class FrmMain
                                     End If
                                 End If
                                 If Field2 >= 0 Then
-                                    If Not grea.Item(Field2).ToString = ("") Then
+                                    If Not grea.Item(Field2).ToString = "" Then
                                         InsertValue = "'" & SQLExpr(LeftStrg(Ext2 & grea.Item(Field2).ToString, 50)) & "'"
 
                                         ValueToInsert = AppendText(ValueToInsert, InsertValue, ",", False)
@@ -169,7 +167,7 @@ Partial Public Class FrmMain
                                     End If
                                 End If
                                 If Field3 >= 0 Then
-                                    If Not grea.Item(Field3).ToString = ("") Then
+                                    If Not grea.Item(Field3).ToString = "" Then
                                         InsertValue = "'" & SQLExpr(LeftStrg(Ext3 & grea.Item(Field3).ToString, 50)) & "'"
 
                                         ValueToInsert = AppendText(ValueToInsert, InsertValue, ",", False)
@@ -178,7 +176,7 @@ Partial Public Class FrmMain
                                     End If
                                 End If
                                 If Field4 >= 0 Then
-                                    If Not grea.Item(Field4).ToString = ("") Then
+                                    If Not grea.Item(Field4).ToString = "" Then
                                         InsertValue = "'" & SQLExpr(LeftStrg(Ext4 & Get_Telefonnumber(grea.Item(Field4).ToString, SVorwahlenExist, TelefonnummernFormat, False), 50)) & "'"
 
                                         ValueToInsert = AppendText(ValueToInsert, InsertValue, ",", False)
@@ -187,7 +185,7 @@ Partial Public Class FrmMain
                                     End If
                                 End If
                                 If Field5 >= 0 Then
-                                    If Not grea.Item(Field5).ToString = ("") Then
+                                    If Not grea.Item(Field5).ToString = "" Then
                                         InsertValue = "'" & SQLExpr(LeftStrg(Ext5 & Get_Telefonnumber(grea.Item(Field5).ToString, SVorwahlenExist, TelefonnummernFormat, False), 50)) & "'"
 
                                         ValueToInsert = AppendText(ValueToInsert, InsertValue, ",", False)
@@ -196,7 +194,7 @@ Partial Public Class FrmMain
                                     End If
                                 End If
                                 If Field6 >= 0 Then
-                                    If Not grea.Item(Field6).ToString = ("") Then
+                                    If Not grea.Item(Field6).ToString = "" Then
                                         InsertValue = "'" & SQLExpr(LeftStrg(Ext6 & Get_Telefonnumber(grea.Item(Field6).ToString, SVorwahlenExist, TelefonnummernFormat, False), 50)) & "'"
 
                                         ValueToInsert = AppendText(ValueToInsert, InsertValue, ",", False)
@@ -205,7 +203,7 @@ Partial Public Class FrmMain
                                     End If
                                 End If
                                 If Field7 >= 0 Then
-                                    If Not grea.Item(Field7).ToString = ("") Then
+                                    If Not grea.Item(Field7).ToString = "" Then
                                         InsertValue = "'" & SQLExpr(LeftStrg(Ext7 & Get_Telefonnumber(grea.Item(Field7).ToString, SVorwahlenExist, TelefonnummernFormat, False), 50)) & "'"
 
                                         ValueToInsert = AppendText(ValueToInsert, InsertValue, ",", False)
@@ -214,7 +212,7 @@ Partial Public Class FrmMain
                                     End If
                                 End If
                                 If Field8 >= 0 Then
-                                    If Not grea.Item(Field8).ToString = ("") Then
+                                    If Not grea.Item(Field8).ToString = "" Then
                                         InsertValue = "'" & SQLExpr(LeftStrg(Ext8 & grea.Item(Field8).ToString, 50)) & "'"
 
                                         ValueToInsert = AppendText(ValueToInsert, InsertValue, ",", False)
@@ -223,7 +221,7 @@ Partial Public Class FrmMain
                                     End If
                                 End If
                                 If Field9 >= 0 Then
-                                    If Not grea.Item(Field9).ToString = ("") Then
+                                    If Not grea.Item(Field9).ToString = "" Then
                                         InsertValue = "'" & SQLExpr(LeftStrg(Ext9 & grea.Item(Field9).ToString, 50)) & "'"
 
                                         ValueToInsert = AppendText(ValueToInsert, InsertValue, ",", False)
@@ -233,7 +231,7 @@ Partial Public Class FrmMain
                                 End If
 
                                 If Field10 >= 0 Then
-                                    If Not grea.Item(Field10).ToString = ("") Then
+                                    If Not grea.Item(Field10).ToString = "" Then
                                         InsertValue = "'" & SQLExpr(LeftStrg(Ext10 & grea.Item(Field10).ToString, 50)) & "'"
 
                                         ValueToInsert = AppendText(ValueToInsert, InsertValue, ",", False)
@@ -254,7 +252,7 @@ Partial Public Class FrmMain
 
 
                                 If Field12 >= 0 Then
-                                    If Not grea.Item(Field12).ToString = ("") Then
+                                    If Not grea.Item(Field12).ToString = "" Then
                                         InsertValue = "'" & SQLExpr(LeftStrg(Ext12 & grea.Item(Field12).ToString, 50)) & "'"
 
                                         ValueToInsert = AppendText(ValueToInsert, InsertValue, ",", False)
@@ -264,7 +262,7 @@ Partial Public Class FrmMain
                                 End If
 
                                 If Field13 >= 0 Then
-                                    If Not grea.Item(Field13).ToString = ("") Then
+                                    If Not grea.Item(Field13).ToString = "" Then
                                         InsertValue = "'" & SQLExpr(LeftStrg(Ext13 & grea.Item(Field13).ToString, 50)) & "'"
 
                                         ValueToInsert = AppendText(ValueToInsert, InsertValue, ",", False)
@@ -274,11 +272,11 @@ Partial Public Class FrmMain
                                 End If
 
                                 If IDField >= 0 Then
-                                    If Not grea.Item(IDField).ToString = ("") Then
+                                    If Not grea.Item(IDField).ToString = "" Then
                                         If IsNumeric(grea.Item(IDField).ToString) Then
                                             ValueToInsert = AppendText(ValueToInsert, grea.Item(IDField).ToString, ",", False)
                                             InsertField = AppendText(InsertField, "IDNumber", ",", False)
-                                            UpdateString = "Select * from [" & Destination & "] where ([IDNumber] IN (" & grea.Item(IDField).ToString & ") AND [FromDatabase] IN (" & CStr(DataBaseNumber) & "))"
+                                            UpdateString = "Select * from [" & Destination & "] where ([IDNumber] IN (" & grea.Item(IDField).ToString & ") AND [FromDatabase] IN (" & DataBaseNumber & "))"
                                         End If
                                     End If
                                 End If
@@ -320,7 +318,7 @@ Partial Public Class FrmMain
                                             ToolStripStatusLabel2.Text = CountToInsert
                                         End If
                                     Else
-                                        InsertString = "UPDATE [" & Destination & "] SET " & UpdateField & " WHERE ([IDNumber] IN (" & grea.Item(IDField).ToString & ") AND [FromDatabase] IN (" & CStr(DataBaseNumber) & "));"
+                                        InsertString = "UPDATE [" & Destination & "] SET " & UpdateField & " WHERE ([IDNumber] IN (" & grea.Item(IDField).ToString & ") AND [FromDatabase] IN (" & DataBaseNumber & "));"
                                         DbCommand.Connection = dbConnect
                                         If ExeCuteQuery(InsertString, DbCommand) Then
                                             CountToUpdate += 1
@@ -381,55 +379,55 @@ Partial Public Class FrmMain
     End Function
     Private Sub GetExtension_1(ByVal DataBaseNumber As Integer)
 
-        Ext1 = Get_InI("Database" & CStr(DataBaseNumber), "Firma", "")
+        Ext1 = Get_InI("Database" & DataBaseNumber, "Firma", "")
         If Ext1 <> "" Then
             Ext1 = Ext1 & " "
         End If
-        Ext2 = Get_InI("Database" & CStr(DataBaseNumber), "Nachname", "")
+        Ext2 = Get_InI("Database" & DataBaseNumber, "Nachname", "")
         If Ext2 <> "" Then
             Ext2 = Ext2 & " "
         End If
-        Ext3 = Get_InI("Database" & CStr(DataBaseNumber), "Vorname", "")
+        Ext3 = Get_InI("Database" & DataBaseNumber, "Vorname", "")
         If Ext3 <> "" Then
             Ext3 = Ext3 & " "
         End If
-        Ext4 = Get_InI("Database" & CStr(DataBaseNumber), "TelefonPrivat", "")
+        Ext4 = Get_InI("Database" & DataBaseNumber, "TelefonPrivat", "")
         If Ext4 <> "" Then
             Ext4 = Ext4 & " "
         End If
-        Ext5 = Get_InI("Database" & CStr(DataBaseNumber), "TelefonGeschaeft", "")
+        Ext5 = Get_InI("Database" & DataBaseNumber, "TelefonGeschaeft", "")
         If Ext5 <> "" Then
             Ext5 = Ext5 & " "
         End If
-        Ext6 = Get_InI("Database" & CStr(DataBaseNumber), "Mobilfunk1", "")
+        Ext6 = Get_InI("Database" & DataBaseNumber, "Mobilfunk1", "")
         If Ext6 <> "" Then
             Ext6 = Ext6 & " "
         End If
-        Ext7 = Get_InI("Database" & CStr(DataBaseNumber), "Mobilfunk2", "")
+        Ext7 = Get_InI("Database" & DataBaseNumber, "Mobilfunk2", "")
         If Ext7 <> "" Then
             Ext7 = Ext7 & " "
         End If
-        Ext8 = Get_InI("Database" & CStr(DataBaseNumber), "Strasse", "")
+        Ext8 = Get_InI("Database" & DataBaseNumber, "Strasse", "")
         If Ext8 <> "" Then
             Ext8 = Ext8 & " "
         End If
-        Ext9 = Get_InI("Database" & CStr(DataBaseNumber), "PLZ", "")
+        Ext9 = Get_InI("Database" & DataBaseNumber, "PLZ", "")
         If Ext9 <> "" Then
             Ext9 = Ext9 & " "
         End If
-        Ext10 = Get_InI("Database" & CStr(DataBaseNumber), "Ort", "")
+        Ext10 = Get_InI("Database" & DataBaseNumber, "Ort", "")
         If Ext10 <> "" Then
             Ext10 = Ext10 & " "
         End If
-        Ext11 = Get_InI("Database" & CStr(DataBaseNumber), "Email", "")
+        Ext11 = Get_InI("Database" & DataBaseNumber, "Email", "")
         If Ext11 <> "" Then
             Ext11 = Ext11 & " "
         End If
-        Ext12 = Get_InI("Database" & CStr(DataBaseNumber), "Extra1", "")
+        Ext12 = Get_InI("Database" & DataBaseNumber, "Extra1", "")
         If Ext12 <> "" Then
             Ext12 = Ext12 & " "
         End If
-        Ext13 = Get_InI("Database" & CStr(DataBaseNumber), "Extra2", "")
+        Ext13 = Get_InI("Database" & DataBaseNumber, "Extra2", "")
         If Ext13 <> "" Then
             Ext13 = Ext13 & " "
         End If

@@ -324,7 +324,7 @@ Module mdlDatabase
             Dim methodName As String = frame.GetMethod().Name
             Dim fileName As String = frame.GetFileName()
             If IsExecutedInIDE() Then
-                MessageBox.Show("Fehler in " & ExtractFileName(fileName) & vbCrLf & "Methode: " & methodName & vbCrLf & "Zeile " & CStr(lineNumber) & vbCrLf & "Meldung:" & ex.Message, PKtName, MessageBoxButtons.OK)
+                MessageBox.Show("Fehler in " & ExtractFileName(fileName) & vbCrLf & "Methode: " & methodName & vbCrLf & "Zeile " & lineNumber & vbCrLf & "Meldung:" & ex.Message, PKtName, MessageBoxButtons.OK)
             Else
                 WriteErrorLogFile(methodName, ExtractFileName(fileName), CStr(lineNumber), ex.Message)
             End If
@@ -362,7 +362,7 @@ Module mdlDatabase
             Dim methodName As String = frame.GetMethod().Name
             Dim fileName As String = frame.GetFileName()
             If IsExecutedInIDE() Then
-                MessageBox.Show("Fehler in " & ExtractFileName(fileName) & vbCrLf & "Methode: " & methodName & vbCrLf & "Zeile " & CStr(lineNumber) & vbCrLf & "Meldung:" & ex.Message, PKtName, MessageBoxButtons.OK)
+                MessageBox.Show("Fehler in " & ExtractFileName(fileName) & vbCrLf & "Methode: " & methodName & vbCrLf & "Zeile " & lineNumber & vbCrLf & "Meldung:" & ex.Message, PKtName, MessageBoxButtons.OK)
             Else
                 WriteErrorLogFile(methodName, ExtractFileName(fileName), CStr(lineNumber), ex.Message)
             End If
@@ -407,7 +407,7 @@ Module mdlDatabase
             Dim methodName As String = frame.GetMethod().Name
             Dim fileName As String = frame.GetFileName()
             If IsExecutedInIDE() Then
-                MessageBox.Show("Fehler in " & ExtractFileName(fileName) & vbCrLf & "Methode: " & methodName & vbCrLf & "Zeile " & CStr(lineNumber) & vbCrLf & "Meldung:" & ex.Message, PKtName, MessageBoxButtons.OK)
+                MessageBox.Show("Fehler in " & ExtractFileName(fileName) & vbCrLf & "Methode: " & methodName & vbCrLf & "Zeile " & lineNumber & vbCrLf & "Meldung:" & ex.Message, PKtName, MessageBoxButtons.OK)
             Else
                 WriteErrorLogFile(methodName, ExtractFileName(fileName), CStr(lineNumber), ex.Message)
             End If
@@ -469,7 +469,7 @@ Module mdlDatabase
             Dim methodName As String = frame.GetMethod().Name
             Dim fileName As String = frame.GetFileName()
             If IsExecutedInIDE() Then
-                MessageBox.Show("Fehler in " & ExtractFileName(fileName) & vbCrLf & "Methode: " & methodName & vbCrLf & "Zeile " & CStr(lineNumber) & vbCrLf & "Meldung:" & ex.Message, PKtName, MessageBoxButtons.OK)
+                MessageBox.Show("Fehler in " & ExtractFileName(fileName) & vbCrLf & "Methode: " & methodName & vbCrLf & "Zeile " & lineNumber & vbCrLf & "Meldung:" & ex.Message, PKtName, MessageBoxButtons.OK)
             Else
                 WriteErrorLogFile(methodName, ExtractFileName(fileName), CStr(lineNumber), ex.Message)
             End If
@@ -508,7 +508,7 @@ Module mdlDatabase
             Dim methodName As String = frame.GetMethod().Name
             Dim fileName As String = frame.GetFileName()
             If IsExecutedInIDE() Then
-                MessageBox.Show("Fehler in " & ExtractFileName(fileName) & vbCrLf & "Methode: " & methodName & vbCrLf & "Zeile " & CStr(lineNumber) & vbCrLf & "Meldung:" & ex.Message, PKtName, MessageBoxButtons.OK)
+                MessageBox.Show("Fehler in " & ExtractFileName(fileName) & vbCrLf & "Methode: " & methodName & vbCrLf & "Zeile " & lineNumber & vbCrLf & "Meldung:" & ex.Message, PKtName, MessageBoxButtons.OK)
             Else
                 WriteErrorLogFile(methodName, ExtractFileName(fileName), CStr(lineNumber), ex.Message)
             End If
@@ -636,7 +636,7 @@ Module mdlDatabase
                 Dim methodName As String = frame.GetMethod().Name
                 Dim fileName As String = frame.GetFileName()
                 If IsExecutedInIDE() Then
-                    MessageBox.Show("Fehler in " & ExtractFileName(fileName) & vbCrLf & "Methode: " & methodName & vbCrLf & "Zeile " & CStr(lineNumber) & vbCrLf & "Meldung:" & ex.Message, PKtName, MessageBoxButtons.OK)
+                    MessageBox.Show("Fehler in " & ExtractFileName(fileName) & vbCrLf & "Methode: " & methodName & vbCrLf & "Zeile " & lineNumber & vbCrLf & "Meldung:" & ex.Message, PKtName, MessageBoxButtons.OK)
                 Else
                     WriteErrorLogFile(methodName, ExtractFileName(fileName), CStr(lineNumber), ex.Message)
                 End If
