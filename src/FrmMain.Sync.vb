@@ -63,7 +63,7 @@ Partial Public Class FrmMain
 
         ' Val of an empty or missing entry gives 0, so an unset ServerType selects the SQL Server
         ' connection.
-        Dim StrServerType As Integer = Val(Get_InI("Database" & DataBaseNumber, "ServerType", ""))
+        Dim MyServerType As Integer = Val(Get_InI("Database" & DataBaseNumber, "ServerType", ""))
         Dim Tabelle As String = Get_InI("Database" & DataBaseNumber, "TabellenName", "")
 
         ' Direkt defaults to "1", so a missing entry counts as set.
@@ -139,7 +139,7 @@ Partial Public Class FrmMain
             SetLabelTxt(0, ToolStripStatusLabel4)
         End If
 
-        Select Case StrServerType
+        Select Case MyServerType
             Case 0
                 Connectionstring = CreateConnenctionSQL(Server, Database, Port, Username, Password, DirektFeld)
             Case 1

@@ -122,10 +122,10 @@ Partial Public Class FrmMain
         RtrnValue = False
         Dim SourceConnectionIsOk As Boolean
         SourceConnectionIsOk = TestConnectionODBC(Odbc_Connection_String)
-        Dim ConDalmetroKontakte As Boolean = TestConnection(SyncConnectionStrg)
+        Dim ConnectionIsOK As Boolean = TestConnection(SyncConnectionStrg)
         ' If either test fails, nothing is read or written, and the method returns False after
         ' resetting the progress bar.
-        If SourceConnectionIsOk And ConDalmetroKontakte Then
+        If SourceConnectionIsOk And ConnectionIsOK Then
             Dim My_Connection As System.Data.Odbc.OdbcConnection
             Dim SyncConnection As OleDbConnection
             My_Connection = New System.Data.Odbc.OdbcConnection(Odbc_Connection_String)

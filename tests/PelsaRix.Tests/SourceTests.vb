@@ -1,6 +1,6 @@
 Imports System.IO
 
-''' <summary>J2 connect a new source, J3 its columns, J4 save, J5 load.</summary>
+''' <summary>Connecting a new source, its columns, saving it and loading it again.</summary>
 Public Class SourceTests
 
     Private Shared Sub SqlServer(p As Programm, Optional password As String = "pelsarix", Optional title As String = "")

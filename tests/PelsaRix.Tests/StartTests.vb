@@ -1,6 +1,6 @@
 Imports System.IO
 
-''' <summary>J1 start and its sync database (J8 creates it).</summary>
+''' <summary>The start and its sync database (the destination settings create it).</summary>
 Public Class StartTests
 
     Private Shared Function Ziele(p As Programm) As List(Of String)

@@ -1,6 +1,6 @@
 Imports System.IO
 
-''' <summary>J6 manual sync from a SQL-Server and an ODBC source, and the rules it rests on; J11 phone numbers.</summary>
+''' <summary>The manual sync from a SQL-Server and an ODBC source, and the rules it rests on; phone numbers.</summary>
 Public Class SyncTests
 
     ''' <summary>Starts with the saved sources, loads the n-th from the Datenbanken menu and clicks Start Sync.</summary>

@@ -1,7 +1,7 @@
 Imports System.Diagnostics
 Imports System.IO
 
-''' <summary>J7 timed task, J8 destination settings, J9 licence, J10 window and tray, J12 start minimized, J13 logs.</summary>
+''' <summary>The timed task, destination settings, licence, window and tray, minimized start, logs.</summary>
 Public Class WindowTests
 
     Private Shared Function Start(ParamArray ini As String()) As Programm
